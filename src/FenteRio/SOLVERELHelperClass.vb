@@ -417,7 +417,7 @@ Public Class SOLVERELHelperClass
 
         Return strSql
     End Function
-    Public Shared Function ProcessSQL(ByVal strSql As String, ByVal blnFormOnly As Boolean, ByVal blnForUpdate As Boolean) As String
+    Public Shared Function ProcessSQL(ByVal strSql As String, Optional ByVal blnFormOnly As Boolean = False, Optional ByVal blnForUpdate As Boolean = False) As String
         Dim colPara As New SolverelParameterContainer
         Return ProcessSQL(strSql, colPara, blnFormOnly, blnForUpdate)
     End Function
