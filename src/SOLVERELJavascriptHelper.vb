@@ -56,7 +56,6 @@ Public Class SOLVERELJavascriptHelper
             build.Append("   if(valideer()){" + vbCrLf)
             build.Append("     document.forms[0].submit(); }" + vbCrLf)
             build.Append("}" + vbCrLf)
-            build.Append("}" + vbCrLf)
 
             build.Append("</script>" + vbCrLf)
 

@@ -42,5 +42,33 @@ Public Class FormTests
         Assert.False(objForm.ProcessSourceCode("INSERT INTO ONBEKEND (naam) VALUES (#naam#)", Values("naam", "x")))
         Assert.Contains("no such table: ONBEKEND", ASPControlFactory.ExecuteModifyService("INSERT INTO ONBEKEND (naam) VALUES (1)"))
     End Sub
+
+    <Fact> Public Sub MetaDataComesFromTheTemplateReportRowsAndPageTitle()
+        TestSite.Request()
+        Dim objForm As New FormFactory2018
+        objForm.MakeForm("3", Values())
+        Assert.Contains("<h2>Fietsen</h2><h2>Molens</h2>", objForm.Controls2HTML())
+        objForm.AddPaginaTitel("PAGETITLE", "Fietsen")
+        objForm.AddPaginaTitel("ANDER", "niet")
+        Assert.Equal("fiets, molen", objForm.Trefwoorden)
+        Assert.Equal("Over molens", objForm.Samenvatting)
+        Assert.Equal("Fietsen", objForm.PaginaTitel)
+    End Sub
+
+    Private Class Viewer
+        Inherits SOLVERELViewerFactory
+        Public ReadOnly Property Html As String
+            Get
+                Return objSB.ToString
+            End Get
+        End Property
+    End Class
+
+    <Fact> Public Sub ViewerHtmlCollectsTheHtml()
+        Dim objViewer As New Viewer
+        objViewer.ViewerHtml("<p>a</p>")
+        objViewer.ViewerHtml("<p>b</p>")
+        Assert.Equal("<p>a</p><p>b</p>", objViewer.Html)
+    End Sub
 End Class
 End Namespace

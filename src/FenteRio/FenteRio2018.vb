@@ -160,7 +160,7 @@ Public Class FormFactory2018
     Public colPara As SolverelParameterContainer
     Public colControl As New SOLVERELControlContainer(Me)
     Public Sub AddTrefwoorden(strTrefwoord As String)
-        strTrefwoorden = IIf(strTrefwoorden.Length > 0, ", ", "") + strTrefwoord
+        strTrefwoorden &= IIf(strTrefwoorden.Length > 0, ", ", "") + strTrefwoord
     End Sub
     Public ReadOnly Property Trefwoorden
         Get

@@ -533,6 +533,8 @@ Public Class HTMLControlBuilder
 
         objPC = New SolverelParameterContainer
         objReport = New HTMLReport
+        objReport.Control = New SOLVERELControl
+        objReport.Control.Parameters2Control(Me.objPC)
         strResult = objReport.VerwerkReport(objPC)
         Return strResult
     End Function

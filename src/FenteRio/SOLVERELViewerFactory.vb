@@ -5,7 +5,7 @@ Imports System.Text
 Namespace FenteRio
 Public Class SOLVERELViewerFactory
     Inherits FormFactory2018
-    Protected objSB As StringBuilder
+    Protected objSB As New StringBuilder
     Sub New()
 
     End Sub

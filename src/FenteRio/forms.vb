@@ -39,9 +39,11 @@ Public Class HTMLReport
                 sbRep.Append(ReportDoubleGroupList())
             Case "TEMPLATE REPORT"
                 sbRep.Append(ReportHtml())
-            Case "LABEL REPORT"
+            Case "HTML LIST REPORT"
+                sbRep.Append(ReportList(False))
+            Case "LABEL REPORT", "HTML LABEL REPORT"
                 sbRep.Append(ReportLabel())
-            Case "DETAIL REPORT"
+            Case "DETAIL REPORT", "HTML DETAIL REPORT"
                 sbRep.Append(ReportDetail())
             Case "MAILMERGE REPORT"
                 sbRep.Append(ReportMailmerge())
