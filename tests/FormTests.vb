@@ -16,7 +16,7 @@ Public Class FormTests
     <Fact> Public Sub MakeFormReadsTheFormAndItsControls()
         TestSite.Request()
         Dim objForm As New FormFactory2018
-        Assert.Equal("", objForm.MakeForm("1", Values("sectie", "land")))
+        Assert.Equal("", objForm.MakeForm("AANM", Values("sectie", "land")))
         Assert.Equal(2, objForm.colControl.CollectionLength)
         Assert.Equal("INSERT INTO AANMELDING (naam, land) VALUES (#naam#, #land#)", objForm.InsertCommand)
         Assert.Contains("section = 'land'", objForm.colControl.GetControl("land").GetControlSQL())

@@ -213,7 +213,7 @@ Public Class FormFactory2018
             objSupplier = db.ExecuteSupply(strSql, True)
             If objSupplier.Read Then
                 pc = objSupplier.GetCurrentRow()
-                MakeFormControls(WebFormId, colPara)
+                MakeFormControls(pc.GetItemValue("webformid"), colPara)
             Else  ' No formdata
                 strError = "Form data not found"
             End If
