@@ -53,6 +53,15 @@ Public Class TestSite
         Return objWriter
     End Function
 
+    ''' <summary>
+    ''' The cookie Gebruiker of a login at this level, as SOLVERELSessionCookie.SetLoginLevel stores it.
+    ''' </summary>
+    Public Shared Function LevelCookie(strLevel As String) As HttpCookie
+        Request()
+        SOLVERELSessionCookie.SetLoginLevel(strLevel)
+        Return HttpContext.Current.Response.Cookies("Gebruiker")
+    End Function
+
     Private Class PostRequest
         Inherits SimpleWorkerRequest
         Private arrBody As Byte()

@@ -467,6 +467,7 @@ Public Class HTMLControlBuilder
         Dim strId As String
         Dim sb As System.Text.StringBuilder
         Dim blnSelected As Boolean
+        Dim objPC As SolverelParameterContainer
 
         blnFirst = True
         blnSelected = False

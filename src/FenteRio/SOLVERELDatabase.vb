@@ -54,28 +54,28 @@ Public Class SOLVERELDatabase
 
     ''' <summary>
     ''' Voert een query uit: met blnForward True worden de rijen voorwaarts gelezen, anders (of na
-    ''' SupplierIsDataSet) in een DataSet gevuld.
+    ''' SupplierIsDataSet) in een DataSet gevuld. Een fout geeft een supplier zonder rijen, en
+    ''' GetErrorMessage de melding.
     ''' </summary>
     Public Function ExecuteSupply(ByVal strSql As String, ByVal blnForward As Boolean) As SOLVERELSupplier
         Dim objSupplier As SOLVERELSupplier
+        Dim objDS As New DataSet
         Try
             Dim objCommand As New SqliteCommand(strSql, objConnection, objTransaction)
             If blnForward And Not blnDataSet Then
                 objSupplier = New SOLVERELSupplier(objCommand.ExecuteReader(), Nothing)
             Else
-                Dim objDS As New DataSet
                 Dim objAdapter As New SqliteDataAdapter(objCommand)
                 objAdapter.Fill(objDS)
                 objSupplier = New SOLVERELSupplier(objDS.CreateDataReader(), objDS)
             End If
-            blnDataSet = False
             strError = ""
         Catch ex As Exception
-            blnDataSet = False
             strError = ex.Message
             SOLVERELHelperClass.SQL2Log(strSql, strError)
-            Throw
+            objSupplier = New SOLVERELSupplier(New DataTable().CreateDataReader(), objDS)
         End Try
+        blnDataSet = False
         colSuppliers.Add(objSupplier)
         Return objSupplier
     End Function
