@@ -10,6 +10,8 @@ cd "$(dirname "$0")"
 SITE=$PWD
 dotnet build Site.vbproj
 mkdir -p App_Data upload images run/tmp
+# The RTF reports read their templates from app_data/, which is App_Data on a case-insensitive file system.
+ln -sfn App_Data app_data
 [ -f App_Data/fenterio.db ] || cat ../src/FenteRio.schema.sql App_Data/sample.sql | sqlite3 App_Data/fenterio.db
 cat > run/nginx.conf <<CONF
 daemon off;
