@@ -594,6 +594,9 @@ Public Class ASPControlFactory
 
         Dim strCtrl As String = objCtrl.ToString
 
+        ' Mono's CheckBoxList holds a CheckBox without an ID; like ProcessSingleParameter, skip controls without one.
+        If objCtrl.ID Is Nothing Then Exit Sub
+
         strCtrl = strCtrl.Replace("System.Web.UI.WebControls.", "")
 
         Select Case strCtrl

@@ -92,6 +92,8 @@ Public Class SOLVERELSessionCookie
     Public Shared Function ProcessSql(strSql As String) As String
         Dim objCookie As HttpCookie
         Dim arrCookieNames() As String = {"Gebruiker", "Controls"}
+        ' The cookie holds the level's code under weblevelid: the level itself goes first.
+        strSql = strSql.Replace("#weblevelid#", EscapeSqlValue(SOLVERELSessionCookie.GetLoginLevel))
         For Each cookieName As String In arrCookieNames
             objCookie = HttpContext.Current.Request.Cookies(cookieName)
             If Not IsNothing(objCookie) Then
@@ -107,7 +109,6 @@ Public Class SOLVERELSessionCookie
             End If
         Next
         strSql = strSql.Replace("#language#", EscapeSqlValue(SOLVERELSessionCookie.GetLanguage))
-        strSql = strSql.Replace("#weblevelid#", EscapeSqlValue(SOLVERELSessionCookie.GetLoginLevel))
         strSql = strSql.Replace("#loginname#", EscapeSqlValue(SOLVERELSessionCookie.GetLoginName))
 
         Return strSql
