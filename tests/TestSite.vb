@@ -36,6 +36,7 @@ Public Class TestSite
             Dim strError As String = ASPControlFactory.ExecuteModifyService(File.ReadAllText(Path.Combine(strBin, strFile)))
             If strError <> "" Then Throw New Exception(strFile & ": " & strError)
         Next
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Directory.Delete(strFolder, True)
         Return strFolder
     End Function
 
