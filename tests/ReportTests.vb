@@ -46,8 +46,7 @@ Public Class ReportTests
         Dim objPC As SolverelParameterContainer = FormTests.Values("formtitle", "Brief", "webformid", "7")
         Dim strSql As String = "SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1"
         Assert.EndsWith("Brief.rtf NIET gevonden", Report("RTF REPORT", strSql, objPC))
-        Directory.CreateDirectory(TestSite.Folder & "app_data")
-        File.WriteAllText(TestSite.Folder & "app_data/Brief.rtf", "{\rtf1 Beste @@naam@@ uit #land#: #lijst#}")
+        File.WriteAllText(TestSite.Folder & "App_Data/Brief.rtf", "{\rtf1 Beste @@naam@@ uit #land#: #lijst#}")
         Dim strLink As String = Report("RTF REPORT", strSql, objPC)
         Assert.StartsWith("<A HREF=""upload/", strLink)
         Dim strRtf As String = File.ReadAllText(TestSite.Folder & strLink.Split(""""c)(1))

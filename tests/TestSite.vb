@@ -18,6 +18,8 @@ Public Class TestSite
         For Each strSub As String In {"App_Data", "upload", "images"}
             Directory.CreateDirectory(strFolder & strSub)
         Next
+        ' As in the example site: the RTF reports read their templates from app_data/, a link to App_Data.
+        Process.Start("ln", "-s App_Data " & strFolder & "app_data").WaitForExit()
         ' In a hosted context the settings come from the site's web.config, here the tests' App.config.
         Dim strBin As String = AppDomain.CurrentDomain.BaseDirectory
         File.Copy(Path.Combine(strBin, "FenteRio.Tests.dll.config"), strFolder & "web.config")
