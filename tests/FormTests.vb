@@ -113,6 +113,10 @@ Public Class FormTests
         Assert.True(objForm.ProcessSourceCode("<subcommand>INSERT INTO AANMELDING (naam, land) VALUES (#naam#, #land#)</subcommand>" &
             "<subcommand><condition>a == b</condition>DELETE FROM AANMELDING</subcommand>", Values("naam", "O'Brien", "land", "BE")))
         Assert.Equal("BE", ASPControlFactory.Statement2SingleRow("SELECT land FROM AANMELDING WHERE naam = 'O''Brien'", "").GetItemValue("land"))
+        ' The conditions see the form's values; a quoted placeholder is bound too, and the no-choice value as NULL.
+        Assert.True(objForm.ProcessSourceCode("<subcommand><condition>#soort# == lid</condition>INSERT INTO AANMELDING (naam, land) VALUES ('#naam#', #land#)</subcommand>" &
+            "<subcommand><condition>#soort# == gast</condition>DELETE FROM AANMELDING WHERE naam = 'Lid'</subcommand>", Values("soort", "lid", "naam", "Lid", "land", "-9999")))
+        Assert.Equal("NULL", ASPControlFactory.Statement2SingleRow("SELECT land FROM AANMELDING WHERE naam = 'Lid'", "").GetItemValue("land"))
         Assert.False(objForm.ProcessSourceCode("INSERT INTO ONBEKEND (naam) VALUES (#naam#)", Values("naam", "x")))
         Assert.Contains("no such table: ONBEKEND", ASPControlFactory.ExecuteModifyService("INSERT INTO ONBEKEND (naam) VALUES (1)"))
     End Sub
@@ -136,8 +140,6 @@ Public Class FormTests
         TestSite.Request()
         Dim objForm As FormFactory2018 = Form("3")
         Assert.Contains("<h2>Fietsen</h2><h2>Molens</h2>", objForm.Controls2HTML())
-        objForm.AddPaginaTitel("PAGETITLE", "Fietsen")
-        objForm.AddPaginaTitel("ANDER", "niet")
         Assert.Equal("fiets, molen", objForm.Trefwoorden)
         Assert.Equal("Over molens", objForm.Samenvatting)
         Assert.Equal("Fietsen", objForm.PaginaTitel)

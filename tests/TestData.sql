@@ -63,7 +63,7 @@ INSERT INTO WEBCONTROL (webformid, controlname, controltype, controllabel, contr
 (2, 'lijst', 'HTML LIST REPORT', 'Lijst', 70, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL),
 (2, 'detail', 'HTML DETAIL REPORT', 'Detail', 71, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL),
 (2, 'etiket', 'HTML LABEL REPORT', 'Etiket', 72, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL),
-(3, 'pagina', 'TEMPLATE REPORT', NULL, 10, 0, 'SELECT ''Fietsen'' AS titel, ''fiets'' AS trefwoorden, ''Over fietsen'' AS samenvatting UNION ALL SELECT ''Molens'', ''molen'', ''Over molens''', NULL, NULL, NULL, '<h2>#titel#</h2>'),
+(3, 'pagina', 'TEMPLATE REPORT', NULL, 10, 0, 'SELECT ''Fietsen'' AS titel, ''fiets'' AS trefwoorden, ''Over fietsen'' AS samenvatting, ''Fietsen'' AS pagetitle UNION ALL SELECT ''Molens'', ''molen'', ''Over molens'', ''''', NULL, NULL, NULL, '<h2>#titel#</h2>'),
 (4, 'akkoord', 'CHECKBOX', 'Akkoord', 10, 0, NULL, NULL, NULL, NULL, NULL),
 (4, 'talen', 'CHECKBOXLIST', 'Talen', 11, 0, 'SELECT searchcode, description FROM WEBCODELIST WHERE section = ''land''', NULL, NULL, NULL, NULL),
 (4, 'keuze', 'HORIZONTAL GROUPBOX', 'Keuze', 12, 0, 'SELECT searchcode, description FROM WEBCODELIST WHERE section = ''land''', NULL, NULL, NULL, NULL),

@@ -374,6 +374,7 @@ Public Class FormFactory2018
     End Function
     Public Sub Control2Meta(objPC As SolverelParameterContainer)
         For Each objPa As SOLVERELParameter In objPC.PCCollection
+            AddPaginaTitel(objPa.GetName, objPa.GetValue)
             If objPa.GetName.ToUpper = "SAMENVATTING" Then
                 AddSamenvatting(objPa.GetValue)
             End If

@@ -1,7 +1,7 @@
 Namespace FenteRio
 Public Class SOLVERELConditionCommand
 
-    Public Shared Function ProcessCommand(strCommand As String) As String()
+    Public Shared Function ProcessCommand(strCommand As String, Optional colPara As SolverelParameterContainer = Nothing) As String()
 
         Dim strConditionCommand As String() = {"</subcommand>"}
 
@@ -13,13 +13,13 @@ Public Class SOLVERELConditionCommand
 
         'De returnwaarde is een array
 
-        strReturn = ProcessCondition(strReturn)
+        strReturn = ProcessCondition(strReturn, colPara)
 
         Return strReturn
 
     End Function
 
-    Private Shared Function ProcessCondition(strCommands As String()) As String()
+    Private Shared Function ProcessCondition(strCommands As String(), colPara As SolverelParameterContainer) As String()
 
         Const C_STR_SEP As String = "</condition>"
 
@@ -44,6 +44,7 @@ Public Class SOLVERELConditionCommand
                 strReturn = strCommand.Split(strConditionCommand, StringSplitOptions.None)
 
                 strCondition = strReturn(0)
+                If colPara IsNot Nothing Then strCondition = colPara.ProcessStatement(strCondition, False)
                 strCommand = strReturn(1)
 
                 'Verwerk de condities. Als aan de conditie is voldaan

@@ -81,8 +81,9 @@ Public Class SOLVERELDatabase
     End Function
 
     ''' <summary>
-    ''' Voert een INSERT, UPDATE of DELETE uit. Elke #naam# van colPara in de statement wordt als
-    ''' parameter met de waarde meegegeven. False bij een fout, waarvan GetErrorMessage de melding geeft.
+    ''' Voert een INSERT, UPDATE of DELETE uit. Elke #naam# of '#naam#' van colPara in de statement wordt als
+    ''' parameter met de waarde meegegeven, -9999 en NULL als database-NULL. False bij een fout, waarvan
+    ''' GetErrorMessage de melding geeft.
     ''' </summary>
     Public Function ExecuteModify(ByVal strSql As String, ByVal colPara As SolverelParameterContainer) As Boolean
         Try
@@ -90,8 +91,9 @@ Public Class SOLVERELDatabase
             For i As Integer = 1 To colPara.GetItemCount
                 Dim strPlaceholder As String = "#" & colPara.GetItemName(i) & "#"
                 If strSql.IndexOf(strPlaceholder, StringComparison.OrdinalIgnoreCase) > -1 Then
-                    strSql = SolverelParameterContainer.ReplaceText(strSql, strPlaceholder, "@p" & i)
-                    objCommand.Parameters.AddWithValue("@p" & i, colPara.GetItemValue(colPara.GetItemName(i)))
+                    strSql = SolverelParameterContainer.ReplaceText(SolverelParameterContainer.ReplaceText(strSql, "'" & strPlaceholder & "'", "@p" & i), strPlaceholder, "@p" & i)
+                    Dim strValue As String = colPara.GetItemValue(colPara.GetItemName(i))
+                    objCommand.Parameters.AddWithValue("@p" & i, IIf(strValue = "-9999" Or strValue = "NULL", DBNull.Value, strValue))
                 End If
             Next
             objCommand.CommandText = strSql

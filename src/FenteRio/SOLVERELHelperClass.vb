@@ -353,7 +353,7 @@ Public Class SOLVERELHelperClass
         Dim objDB As SOLVERELDatabase
         objDB = GetConnection()
         Try
-            arStatement = SOLVERELConditionCommand.ProcessCommand(strSql)
+            arStatement = SOLVERELConditionCommand.ProcessCommand(strSql, colPara)
             blnResult = True
             For Each strStatement In arStatement
                 If blnResult And strStatement.Length > 0 Then
