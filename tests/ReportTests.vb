@@ -42,15 +42,15 @@ Public Class ReportTests
     End Sub
 
     <Fact> Public Sub RtfReportMergesTheRowAndTheFormsReportsIntoItsTemplate()
-        TestSite.Request()
+        TestSite.Request("webformid=BRIEF")
         Dim objPC As SolverelParameterContainer = FormTests.Values("formtitle", "Brief", "webformid", "7")
         Dim strSql As String = "SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1"
         Assert.EndsWith("Brief.rtf NIET gevonden", Report("RTF REPORT", strSql, objPC))
-        File.WriteAllText(TestSite.Folder & "App_Data/Brief.rtf", "{\rtf1 Beste @@naam@@ uit #land#: #lijst#}")
+        File.WriteAllText(TestSite.Folder & "App_Data/Brief.rtf", "{\rtf1 Beste @@naam@@ uit #land#: #lijst#Etiket: #etiket#}")
         Dim strLink As String = Report("RTF REPORT", strSql, objPC)
         Assert.StartsWith("<A HREF=""upload/", strLink)
         Dim strRtf As String = File.ReadAllText(TestSite.Folder & strLink.Split(""""c)(1))
-        Assert.Equal("{\rtf1 Beste Jan uit NL: " & vbCrLf & "Jan \tab NL" & vbCrLf & " \par }", strRtf)
+        Assert.Equal("{\rtf1 Beste Jan uit NL: " & vbCrLf & "Jan \tab NL" & vbCrLf & " \par Etiket: Jan \par NL \par  \par }", strRtf)
     End Sub
 
     <Fact> Public Sub ReportsAndViewersWithoutRows()

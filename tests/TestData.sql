@@ -63,6 +63,7 @@ INSERT INTO WEBCONTROL (webformid, controlname, controltype, controllabel, contr
 (2, 'lijst', 'HTML LIST REPORT', 'Lijst', 70, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL),
 (2, 'detail', 'HTML DETAIL REPORT', 'Detail', 71, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL),
 (2, 'etiket', 'HTML LABEL REPORT', 'Etiket', 72, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL),
+(2, 'sjabloon', 'HTML HTML REPORT', 'Sjabloon', 73, 0, 'SELECT naam FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, '<em>#naam#</em>'),
 (3, 'pagina', 'TEMPLATE REPORT', NULL, 10, 0, 'SELECT ''Fietsen'' AS titel, ''fiets'' AS trefwoorden, ''Over fietsen'' AS samenvatting, ''Fietsen'' AS pagetitle UNION ALL SELECT ''Molens'', ''molen'', ''Over molens'', ''''', NULL, NULL, NULL, '<h2>#titel#</h2>'),
 (4, 'akkoord', 'CHECKBOX', 'Akkoord', 10, 0, NULL, NULL, NULL, NULL, NULL),
 (4, 'talen', 'CHECKBOXLIST', 'Talen', 11, 0, 'SELECT searchcode, description FROM WEBCODELIST WHERE section = ''land''', NULL, NULL, NULL, NULL),
@@ -77,6 +78,7 @@ INSERT INTO WEBCONTROL (webformid, controlname, controltype, controllabel, contr
 (4, 'detail', 'DETAIL REPORT', 'Detail', 31, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL),
 (4, 'etiket', 'LABEL REPORT', 'Etiket', 32, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL),
 (5, 'mail', 'EMAILCOMMAND', '<subcommand>Naam: @@naam@@</subcommand><subcommand><condition>@@land@@ == BE</condition>uit Belgie</subcommand>', 10, 0, NULL, NULL, NULL, NULL, NULL),
-(7, 'lijst', 'HTML LIST REPORT', 'Lijst', 10, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL);
+(7, 'lijst', 'HTML LIST REPORT', 'Lijst', 10, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL),
+(7, 'etiket', 'HTML LABEL REPORT', 'Etiket', 20, 0, 'SELECT naam, land FROM AANMELDING WHERE aanmeldingid = 1', NULL, NULL, NULL, NULL);
 INSERT INTO WEBCONTROL (webformid, controlname, controltype, controllabel, controlorder, weblevelid) VALUES (1, 'beheer', 'SINGLELINEEDIT', 'Beheer', 60, 5);
 UPDATE WEBCONTROL SET controlhtml = '<li>#naam#</li>', controlhtmlheader = '<h4>#land#</h4><ul>', controlhtmlfooter = '</ul>' WHERE controlname = 'punten';

@@ -585,7 +585,7 @@ Public Class HTMLControlBuilder
         lst = IO.Directory.GetFiles(SOLVERELHelperClass.GetImageMap(True))
 
         For Each strItem In lst
-            strItem = strItem.Replace(SOLVERELHelperClass.GetImageMap(True) & "\", SOLVERELHelperClass.GetImageMap(False) & "/")
+            strItem = strItem.Replace(SOLVERELHelperClass.GetImageMap(True) & IO.Path.DirectorySeparatorChar, SOLVERELHelperClass.GetImageMap(False) & "/")
             strItem = strItem.ToLower
             blnOK = False
             For Each strFile In ary

@@ -37,7 +37,7 @@ Public Class HTMLReport
                 sbRep.Append(ReportGroupList())
             Case "DOUBLE GROUP REPORT"
                 sbRep.Append(ReportDoubleGroupList())
-            Case "TEMPLATE REPORT"
+            Case "TEMPLATE REPORT", "HTML HTML REPORT"
                 sbRep.Append(ReportHtml())
             Case "HTML LIST REPORT"
                 sbRep.Append(ReportList(False))
@@ -63,9 +63,9 @@ Public Class HTMLReport
         Dim objSP As SOLVERELSupplier
         Dim objSPControl As SOLVERELSupplier
 
-        strSQL = SOLVERELHelperClass.ProcessSQL(strSQL, False, False)
-
         strSQL = strSQL.Replace("#webformid#", strFormId)
+
+        strSQL = SOLVERELHelperClass.ProcessSQL(strSQL, False, False)
         Dim objD As New SOLVERELDatabase
         Dim strControl As String
 
@@ -102,6 +102,9 @@ Public Class HTMLReport
             strText = strText.Replace("<TH>", "")
             strText = strText.Replace("<TR>", "")
             strText = strText.Replace("<TD>", "")
+            strText = strText.Replace("<BR>", " \par ")
+            strText = strText.Replace("</P>", " \par ")
+            strText = strText.Replace("<P>", "")
         End If
         Return strText
 
