@@ -55,10 +55,11 @@ Public Class ControlFactoryTests
         Assert.Equal("-999", colValues.GetItemValue("talen"))
         Assert.Equal("0", colValues.GetItemValue("akkoord"))
         ASPControlFactory.ParameterContainer2Controls(objPage.Controls, FormTests.Values("land", "NL", "talen", "b,c", "keuze", "x", "lijst", "p",
-            "naam", "NULL", "datum", "2018-01-02", "verborgen", "v", "dag", "2018-01-02", "tekst", "Hallo"))
+            "naam", "NULL", "akkoord", "1", "datum", "2018-01-02", "verborgen", "v", "dag", "2018-01-02", "tekst", "Hallo"))
         Assert.Equal("NL x p  v Hallo 2018-01-02", String.Join(" ", objLand.SelectedValue, objKeuze.SelectedValue, objLijst.SelectedValue, objNaam.Text,
             objVerborgen.Value, objTekst.Text, objDag.SelectedDate.ToString("yyyy-MM-dd")))
         Assert.Equal("2018-01-02", objDatum.Text)
+        Assert.True(objAkkoord.Checked)
         Assert.Equal("False True True", String.Join(" ", objTalen.Items.Cast(Of ListItem).Select(Function(objItem) objItem.Selected)))
     End Sub
 

@@ -1,7 +1,6 @@
-Imports System.Collections.Specialized
-Imports System.Configuration
 Imports System.IO
 Imports System.Web
+Imports System.Web.SessionState
 Imports Xunit
 
 Namespace FenteRio
@@ -46,6 +45,22 @@ Public Class HelperTests
         Assert.Equal("''s-Hertogenbosch", SOLVERELSessionCookie.ProcessSql("#stad#"))
         TestSite.Request()
         Assert.Equal("1 NL", SOLVERELSessionCookie.GetLoginLevel() & " " & SOLVERELSessionCookie.GetLanguage())
+        TestSite.Request("", Nothing, {TestSite.LevelCookie("6")})
+        Assert.Equal("6|6", SOLVERELSessionCookie.GetLoginLevel() & SOLVERELSessionCookie.ProcessSql("|#weblevelid#"))
+    End Sub
+
+    <Fact> Public Sub WithUseSessionForWebLevelTheLoginIsKeptInTheSession()
+        TestSite.Request()
+        SessionStateUtility.AddHttpSessionStateToContext(HttpContext.Current, New HttpSessionStateContainer("sessie", New SessionStateItemCollection,
+            Nothing, 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
+        TestSite.Setting("UseSessionForWebLevel", "Y")
+        Try
+            SOLVERELSessionCookie.SetLoginLevel("3", "piet")
+            Assert.Equal("3 piet", SOLVERELSessionCookie.GetLoginLevel() & " " & SOLVERELSessionCookie.GetLoginName())
+            Assert.Equal(0, HttpContext.Current.Response.Cookies.Count)
+        Finally
+            TestSite.Setting("UseSessionForWebLevel", "N")
+        End Try
     End Sub
 
     <Fact> Public Sub LoginDataIsTheRowOfANameAndItsPassword()
@@ -108,15 +123,13 @@ Public Class HelperTests
         TestSite.Request()
         SOLVERELHelperClass.Error2Log(New InvalidOperationException("Fout in de test"))
         Assert.Contains("System.InvalidOperationException: Fout in de test", File.ReadAllText(TestSite.Folder & "App_Data/Error.log"))
-        Dim colSettings As NameValueCollection = ConfigurationManager.AppSettings
-        GetType(NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(colSettings, False)
-        colSettings("ErrorDebug") = "SQL"
+        TestSite.Setting("ErrorDebug", "SQL")
         Try
             ASPControlFactory.ExecuteModifyService("DELETE FROM ONBEKEND")
             Dim strLog As String = File.ReadAllText(TestSite.Folder & "App_Data/SQL.log")
             Assert.Contains("SQL: DELETE FROM ONBEKEND" & vbLf & "Error: SQLite error" & vbLf & "no such table: ONBEKEND", strLog.Replace(vbCr, ""))
         Finally
-            colSettings("ErrorDebug") = "Yes"
+            TestSite.Setting("ErrorDebug", "Yes")
         End Try
     End Sub
 

@@ -87,8 +87,8 @@ Public Class NavigationTests
         TestSite.Request()
         Dim strSql As String = "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 11) SELECT 'zee' AS termen FROM n " &
             "UNION ALL SELECT 'fiets, molen' UNION ALL SELECT ' Fiets' UNION ALL SELECT NULL"
-        Assert.Equal("<a class='tagcloud2'target='_blank' href='zoek.aspx?q=fiets' >Fiets</a> <a class='tagcloud1'target='_blank' href='zoek.aspx?q=molen' >Molen</a> " &
-            "<a class='tagcloud5'target='_blank' href='zoek.aspx?q=zee' >Zee</a> ", New SOLVERELTagCloud(strSql, "termen", "zoek.aspx?q=", True).Load())
+        Assert.Equal("<a class='tagcloud2' target='_blank' href='zoek.aspx?q=fiets' >Fiets</a> <a class='tagcloud1' target='_blank' href='zoek.aspx?q=molen' >Molen</a> " &
+            "<a class='tagcloud5' target='_blank' href='zoek.aspx?q=zee' >Zee</a> ", New SOLVERELTagCloud(strSql, "termen", "zoek.aspx?q=", True).Load())
         Dim objCloud As New SOLVERELTagCloud("SELECT 'a, bb' AS t", "t", "#")
         objCloud.SetTemplate("[#key#]")
         Assert.Equal("[bb]", objCloud.Load())

@@ -1,3 +1,5 @@
+Imports System.Collections.Specialized
+Imports System.Configuration
 Imports System.IO
 Imports System.Web
 Imports System.Web.Hosting
@@ -57,13 +59,23 @@ Public Class TestSite
     End Function
 
     ''' <summary>
-    ''' The cookie Gebruiker of a login at this level, as SOLVERELSessionCookie.SetLoginLevel stores it.
+    ''' The cookie Gebruiker of a login at this level, as SOLVERELSessionCookie.SetLoginLevel stores it and
+    ''' the browser sends its text back.
     ''' </summary>
     Public Shared Function LevelCookie(strLevel As String) As HttpCookie
         Request()
         SOLVERELSessionCookie.SetLoginLevel(strLevel)
-        Return HttpContext.Current.Response.Cookies("Gebruiker")
+        Return New HttpCookie("Gebruiker", HttpContext.Current.Response.Cookies("Gebruiker").Value)
     End Function
+
+    ''' <summary>
+    ''' Gives a setting of the library another value.
+    ''' </summary>
+    Public Shared Sub Setting(strName As String, strValue As String)
+        Dim colSettings As NameValueCollection = ConfigurationManager.AppSettings
+        GetType(NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(colSettings, False)
+        colSettings(strName) = strValue
+    End Sub
 
     Private Class PostRequest
         Inherits SimpleWorkerRequest

@@ -713,6 +713,10 @@ Public Class ASPControlFactory
 
                         objDropdown.SelectedValue = colPara.GetItemValue4Control(objCtrl.ID)
 
+                    Case "CheckBox"
+
+                        DirectCast(objCtrl, CheckBox).Checked = colPara.GetItemValue4Control(objCtrl.ID) = "1"
+
                     Case "CheckBoxList"
 
                         objCheckbox = DirectCast(objCtrl, CheckBoxList)

@@ -6,7 +6,7 @@ Namespace FenteRio
 Public Class SOLVERELSessionCookie
 
     Private Const strLevels As String = "1,2,3,4,5,6,7,8,9,10,11,12"
-    Private Const strStorages As String = "GKL,X2W,M47,G64,H4Z,&HZ,GZ@,KMQ,DF1,TGZ,HKT,)GZ"
+    Private Const strStorages As String = "GKL,X2W,M47,G64,H4Z,JHZ,GZ@,KMQ,DF1,TGZ,HKT,)GZ"
     Protected Shared Function ConvertLevel2Storage(strLevel As String) As String
         Dim arrLevels() As String = strLevels.Split(",")
         Dim arrStorages() As String = strStorages.Split(",")
@@ -117,7 +117,9 @@ Public Class SOLVERELSessionCookie
         Dim strWaarde As String = "1"
         Try
             Dim oCookie As HttpCookie = HttpContext.Current.Request.Cookies("gebruiker")
-            If oCookie IsNot Nothing Then
+            If ConfigurationManager.AppSettings("UseSessionForWebLevel").ToUpper = "Y" Then
+                strWaarde = HttpContext.Current.Session("weblevelid")
+            ElseIf oCookie IsNot Nothing Then
                 strWaarde = ConvertStorage2Level(oCookie.Values("weblevelid"))
             End If
         Catch ex As Exception
@@ -130,7 +132,9 @@ Public Class SOLVERELSessionCookie
         Dim strName As String = "1"
         Try
             Dim oCookie As HttpCookie = HttpContext.Current.Request.Cookies("gebruiker")
-            If oCookie IsNot Nothing Then
+            If ConfigurationManager.AppSettings("UseSessionForWebLevel").ToUpper = "Y" Then
+                strName = HttpContext.Current.Session("loginname")
+            ElseIf oCookie IsNot Nothing Then
                 strName = oCookie.Values("loginname")
             End If
         Catch ex As Exception

@@ -69,7 +69,7 @@ Public Class SOLVERELTagCloud
 
                     Dim strItem As String = strTemplate.Replace("#class#", strStyle).Replace("#url#", strLink & k).Replace("#key#", k).Replace("#titel#", k.Substring(0, 1).ToUpper & k.Substring(1).ToLower)
                     If TargetBlank = True Then
-                        strItem = strItem.Replace(" href=", "target='_blank' href=")
+                        strItem = strItem.Replace(" href=", " target='_blank' href=")
                     End If
 
                     strReturn &= strItem
