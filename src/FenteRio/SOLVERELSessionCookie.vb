@@ -27,12 +27,18 @@ Public Class SOLVERELSessionCookie
         Next
         Return arrLevels(0)
     End Function
+    ''' <summary>
+    ''' Met de instelling UseSessionForWebLevel op Y staan niveau en naam in de sessie, anders in cookie Gebruiker.
+    ''' </summary>
+    Private Shared Function UseSessionForWebLevel() As Boolean
+        Return ConfigurationManager.AppSettings("UseSessionForWebLevel").ToUpper = "Y"
+    End Function
     Public Shared Sub ClearCookies()
         HttpContext.Current.Response.Cookies.Clear()
     End Sub
 
     Public Shared Sub SetLoginLevel(ByVal strLevel As String)
-        If ConfigurationManager.AppSettings("UseSessionForWebLevel").ToUpper = "Y" Then
+        If UseSessionForWebLevel() Then
             HttpContext.Current.Session("weblevelid") = strLevel
         Else
             Dim objCookie As HttpCookie
@@ -44,7 +50,7 @@ Public Class SOLVERELSessionCookie
     End Sub
 
     Public Shared Sub SetLoginLevel(ByVal strLevel As String, ByVal strNaam As String)
-        If ConfigurationManager.AppSettings("UseSessionForWebLevel").ToUpper = "Y" Then
+        If UseSessionForWebLevel() Then
             HttpContext.Current.Session("weblevelid") = strLevel
             HttpContext.Current.Session("loginname") = strNaam
         Else
@@ -117,7 +123,7 @@ Public Class SOLVERELSessionCookie
         Dim strWaarde As String = "1"
         Try
             Dim oCookie As HttpCookie = HttpContext.Current.Request.Cookies("gebruiker")
-            If ConfigurationManager.AppSettings("UseSessionForWebLevel").ToUpper = "Y" Then
+            If UseSessionForWebLevel() Then
                 strWaarde = HttpContext.Current.Session("weblevelid")
             ElseIf oCookie IsNot Nothing Then
                 strWaarde = ConvertStorage2Level(oCookie.Values("weblevelid"))
@@ -132,7 +138,7 @@ Public Class SOLVERELSessionCookie
         Dim strName As String = "1"
         Try
             Dim oCookie As HttpCookie = HttpContext.Current.Request.Cookies("gebruiker")
-            If ConfigurationManager.AppSettings("UseSessionForWebLevel").ToUpper = "Y" Then
+            If UseSessionForWebLevel() Then
                 strName = HttpContext.Current.Session("loginname")
             ElseIf oCookie IsNot Nothing Then
                 strName = oCookie.Values("loginname")
