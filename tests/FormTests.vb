@@ -49,7 +49,9 @@ Public Class FormTests
         TestSite.Request()
         Dim objForm As FormFactory2018 = Form("1", "sectie", "land")
         objForm.colControl.SetControlValue("land", "BE")
+        objForm.colControl.SetControlValue("naam", "Tom & ""Jerry""")
         Dim strHtml As String = objForm.Controls2HTML()
+        Assert.Contains("name=""naam"" id=""naam"" value=""Tom &amp; &quot;Jerry&quot;""", strHtml)
         Assert.StartsWith("<table class='table table-striped' ><tr><td>Naam*</td><td><input type=""text"" required name=""naam""", strHtml)
         Assert.Contains("<option selected value=""BE"" >Belgie</option>", strHtml)
         Assert.Contains("<option value=""NL"" >Nederland</option>", strHtml)
@@ -103,6 +105,9 @@ Public Class FormTests
         Assert.True(objNew.colControl.SetControlValue("NAAM", "NULL"))
         Assert.Equal("", objNew.colControl.GetControl("naam").ControlValue)
         Assert.False(objNew.colControl.SetControlValue("onbekend", "x"))
+        ' A missing value empties the control, a date among them.
+        Assert.True(objNew.colControl.SetControlValue("geboren", Nothing) And objNew.colControl.SetControlValue("naam", Nothing))
+        Assert.Equal("", objNew.colControl.GetControl("geboren").ControlValue & objNew.colControl.GetControl("naam").ControlValue)
         TestSite.Request("id=999")
         Assert.False(objNew.LoadSelectData2Control())
     End Sub

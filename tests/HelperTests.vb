@@ -21,16 +21,20 @@ Public Class HelperTests
         TestSite.Request()
         SOLVERELSessionCookie.SetLoginLevel("3", "piet")
         SOLVERELSessionCookie.SetLanguage("EN")
-        SOLVERELSessionCookie.SetParameters(FormTests.Values("stad", "Delft", "weblevelid", "12"))
+        SOLVERELSessionCookie.SetParameters(FormTests.Values("stad", "Delft", "weblevelid", "12", "nummers", "1,2"))
         Dim colCookies As HttpCookieCollection = HttpContext.Current.Response.Cookies
         Assert.Equal("M47", colCookies("Gebruiker").Values("weblevelid"))
         TestSite.Request("", Nothing, {colCookies("Gebruiker"), colCookies("Taal")})
         Assert.Equal("3 piet EN Delft", String.Join(" ", SOLVERELSessionCookie.GetLoginLevel(), SOLVERELSessionCookie.GetLoginName(),
             SOLVERELSessionCookie.GetLanguage(), SOLVERELSessionCookie.GetCookieValue("stad")))
-        Assert.Equal("3|piet|EN|Delft", SOLVERELSessionCookie.ProcessSql("#weblevelid#|#loginname#|#language#|#stad#"))
+        ' A cookie value goes in as SQL text, whether its placeholder stands between quotes or not; numbers stay numbers.
+        Assert.Equal("3|'piet'|'EN'|'Delft'|1,2", SOLVERELSessionCookie.ProcessSql("#weblevelid#|'#loginname#'|#language#|#stad#|#nummers#"))
         Assert.Equal("Delft", SOLVERELSessionCookie.GetCurrentCookiesAsParameters().GetItemValue("stad"))
+        ' Logging out: the browser gets its cookies back expired.
         SOLVERELSessionCookie.ClearCookies()
-        Assert.Equal(0, HttpContext.Current.Response.Cookies.Count)
+        colCookies = HttpContext.Current.Response.Cookies
+        Assert.Equal({"Gebruiker", "Taal"}, colCookies.AllKeys)
+        Assert.True(colCookies("Gebruiker").Expires < DateTime.Now AndAlso colCookies("Taal").Expires < DateTime.Now)
     End Sub
 
     <Fact> Public Sub TheLoginLevelIsStoredAsItsCode()
@@ -42,7 +46,12 @@ Public Class HelperTests
         objCookie.Values("stad") = "'s-Hertogenbosch"
         TestSite.Request("", Nothing, {objCookie})
         Assert.Equal("1", SOLVERELSessionCookie.GetLoginLevel())
-        Assert.Equal("''s-Hertogenbosch", SOLVERELSessionCookie.ProcessSql("#stad#"))
+        Assert.Equal("'''s-Hertogenbosch'", SOLVERELSessionCookie.ProcessSql("'#stad#'"))
+        ' A code that the client puts in the cookie itself gives no level.
+        objCookie = TestSite.LevelCookie("3")
+        objCookie.Values("weblevelid") = ")GZ"
+        TestSite.Request("", Nothing, {objCookie})
+        Assert.Equal("1", SOLVERELSessionCookie.GetLoginLevel())
         TestSite.Request()
         Assert.Equal("1 NL", SOLVERELSessionCookie.GetLoginLevel() & " " & SOLVERELSessionCookie.GetLanguage())
         TestSite.Request("", Nothing, {TestSite.LevelCookie("6")})

@@ -92,6 +92,8 @@ Public Class NavigationTests
         Dim objCloud As New SOLVERELTagCloud("SELECT 'a, bb' AS t", "t", "#")
         objCloud.SetTemplate("[#key#]")
         Assert.Equal("[bb]", objCloud.Load())
+        Assert.Equal("<a class='tagcloud1' href='#r&amp;b' >R&amp;b</a> <a class='tagcloud1' href='#rock&#39;n roll' >Rock&#39;n roll</a> ",
+            New SOLVERELTagCloud("SELECT 'r&b, rock''n roll' AS t", "t", "#").Load())
     End Sub
 
     Private Class Matrix
@@ -130,6 +132,18 @@ Public Class NavigationTests
         Assert.EndsWith("<a href='FrmDetail.aspx?module=DIAGRAM&id=20' >Overzicht</a> | </span>", SOLVERELHelperClass.KruimelSpoor("DIAGRAM", "20"))
         Assert.EndsWith("<a href='FrmDetail.aspx?module=PACKAGE&id=2' >Processen</a> | </span>", SOLVERELHelperClass.KruimelSpoor("PACKAGE", "2"))
         Assert.Equal("", SOLVERELHelperClass.KruimelSpoor("ELEMENT", "10 OR 1=1"))
+        ASPControlFactory.ExecuteModifyService("UPDATE t_package SET name = 'R&D' WHERE package_id = 2")
+        Try
+            Assert.EndsWith("<a href='FrmDetail.aspx?module=PACKAGE&id=2' >R&amp;D</a> | </span>", SOLVERELHelperClass.KruimelSpoor("PACKAGE", "2"))
+            Dim objTree As New LoadTreeView
+            objTree.AddElement("Package")
+            objTree.rootpackage_id = "1"
+            Dim objModel As New TreeNode("Model", "RootPackage")
+            objTree.PopulateNode(objModel, True)
+            Assert.Equal("R&amp;D", Children(objModel))
+        Finally
+            ASPControlFactory.ExecuteModifyService("UPDATE t_package SET name = 'Processen' WHERE package_id = 2")
+        End Try
     End Sub
 End Class
 End Namespace

@@ -31,12 +31,17 @@ Public Class ReportTests
 
     <Fact> Public Sub MailMergeReportsWriteTheRowsToTheirDownloads()
         TestSite.Request()
-        Assert.Equal("<A HREF=""upload/download.xls"" download target='_blank' >Download bestand</A>" & vbCrLf, Report("MAILMERGE REPORT", GroupSql))
+        ' Each run writes a file of its own: a second user's report leaves the first one's rows alone.
+        Dim strLink As String = Report("MAILMERGE REPORT", GroupSql)
+        Dim strXmlLink As String = Report("MAILMERGE XMLREPORT", GroupSql)
+        Assert.NotEqual(strLink, Report("MAILMERGE REPORT", "SELECT 'C' AS groep"))
+        Assert.NotEqual(strXmlLink, Report("MAILMERGE XMLREPORT", "SELECT 'C' AS groep"))
+        Assert.Matches("^<A HREF=""upload/download\w+\.xls"" download target='_blank' >Download bestand</A>\r\n$", strLink)
         Assert.Equal({"groep" & vbTab & "sub" & vbTab & "nr", "A" & vbTab & "x" & vbTab & "1", "A" & vbTab & "y" & vbTab & "2", "B" & vbTab & "y" & vbTab},
-            File.ReadAllLines(TestSite.Folder & "upload/download.xls"))
-        Assert.Equal("<A HREF=""upload/download.xml"" target='_blank' download >Download bestand</A>" & vbCrLf, Report("MAILMERGE XMLREPORT", GroupSql))
+            File.ReadAllLines(TestSite.Folder & strLink.Split(""""c)(1)))
+        Assert.Matches("^<A HREF=""upload/download\w+\.xml"" target='_blank' download >Download bestand</A>\r\n$", strXmlLink)
         Dim objDS As New DataSet
-        objDS.ReadXml(TestSite.Folder & "upload/download.xml")
+        objDS.ReadXml(TestSite.Folder & strXmlLink.Split(""""c)(1))
         Assert.Equal(3, objDS.Tables(0).Rows.Count)
         Assert.Equal("y", objDS.Tables(0).Rows(2)("sub"))
     End Sub

@@ -427,6 +427,7 @@ Public Class ASPControlFactory
             dbDB.OpenConnection(False)
             dbDB.SupplierIsDataSet()
             dSet = dbDB.ExecuteSupply(sql, False).GetDataSet()
+            dbDB.CloseConnection(False)
 
         Catch ex As Exception
 

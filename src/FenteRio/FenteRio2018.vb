@@ -109,9 +109,8 @@ Public Class SOLVERELControlContainer
         If FindKey(Name) Then
             blnReturn = True
             Dim ctl As SOLVERELControl = objCol.Item(Name)
-            If ctl.ControlType.ToUpper = "CALENDARSLE" And Value.Length > 5 Then
-                Dim dat As DateTime
-                DateTime.TryParse(Value, dat)
+            Dim dat As DateTime
+            If ctl.ControlType.ToUpper = "CALENDARSLE" AndAlso Len(Value) > 5 AndAlso DateTime.TryParse(Value, dat) Then
                 ctl.ControlValue = dat.ToString("yyyy-MM-dd")
             Else
                 ctl.ControlValue = SOLVERELHelperClass.NullIsEmpty(Value)
@@ -322,14 +321,13 @@ Public Class FormFactory2018
         strBody = strBody.Replace("Alt=""""", "")
         strBody = strBody.Replace("Title=""""", "")
         strBody = strBody.Replace("||", "'")
-        strBody = HttpUtility.HtmlDecode(strBody)
         '  Than wrap the supplied data in the supplied header and footer and output the html.
         Return strHeader + strBody + strFooter
     End Function
     Public Function LoadSelectData2Control() As Boolean
         Dim blnReturn As Boolean = False
         Dim pc As New SolverelParameterContainer ' Container whitch will be filled by geselecteerdegegevens 
-        Dim db As SOLVERELDatabase
+        Dim db As SOLVERELDatabase = Nothing
         Dim strSelectSql As String
         Dim sqlstatement As String
 
@@ -352,6 +350,8 @@ Public Class FormFactory2018
             End If
         Catch ex As Exception
             SOLVERELHelperClass.Error2Log(ex)
+        Finally
+            If db IsNot Nothing Then db.CloseConnection(True)
         End Try
         Return blnReturn
     End Function

@@ -75,10 +75,10 @@ Public Class SOLVERELHelperClass
                         Else
                             strModuleName = strModule
                         End If
-                        Dim strNuweKruimel As String = String.Format("<a href='FrmDetail.aspx?module={2}&id={1}' >{0}</a> | ", dr("Name"), dr("id"), strModuleName.ToUpper)
+                        Dim strNuweKruimel As String = String.Format("<a href='FrmDetail.aspx?module={2}&id={1}' >{0}</a> | ", HttpUtility.HtmlEncode(dr("Name").ToString), dr("id"), strModuleName.ToUpper)
                         If blnUseStatus Then
                             If dr("Status") <> "Approved" Then
-                                strNuweKruimel = dr("Name").ToString & " | "
+                                strNuweKruimel = HttpUtility.HtmlEncode(dr("Name").ToString) & " | "
                             End If
                         End If
                         If Not strKruimel1.Contains(strNuweKruimel) Then
@@ -137,7 +137,7 @@ Public Class SOLVERELHelperClass
         Return strUrl
     End Function
     Public Shared Function NullIsEmpty(ByVal waarde As String) As String
-        If waarde.ToUpper = "NULL" Then
+        If waarde Is Nothing OrElse waarde.ToUpper = "NULL" Then
             waarde = ""
         End If
         Return waarde

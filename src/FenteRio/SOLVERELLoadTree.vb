@@ -137,7 +137,7 @@ Public Class SOLVERELLoadTree
     Public Function SetNode(ByVal strKey As String, ByVal strTitle As String, ByVal strUrl As String, ByVal strImageUrl As String, ByVal blnPopulateOnDemand As Boolean) As TreeNode
         Dim tn As New TreeNode
         tn.Value = strKey
-        tn.Text = strTitle
+        tn.Text = System.Web.HttpUtility.HtmlEncode(strTitle)
         If strUrl.Length > 0 Then tn.NavigateUrl = strUrl & strKey
         tn.PopulateOnDemand = blnPopulateOnDemand
         tn.ImageUrl = strImageUrl
@@ -151,7 +151,7 @@ Public Class SOLVERELLoadTree
     Public Function SetNode(ByVal strKey As String, ByVal strTitle As String, ByVal strUrl As String, ByVal strImageUrl As String, ByVal blnPopulateOnDemand As Boolean, ByVal strGuid As String) As TreeNode
         Dim tn As New TreeNode
         tn.Value = strKey
-        tn.Text = strTitle
+        tn.Text = System.Web.HttpUtility.HtmlEncode(strTitle)
         If strUrl.Length > 0 Then tn.NavigateUrl = strUrl & strGuid
         tn.PopulateOnDemand = blnPopulateOnDemand
         tn.ImageUrl = strImageUrl
@@ -162,7 +162,7 @@ Public Class SOLVERELLoadTree
     Public Function SetNode(ByVal strKey As String, ByVal strTitle As String, ByVal strUrl As String) As TreeNode
         Dim tn As New TreeNode
         tn.Value = strKey
-        tn.Text = strTitle
+        tn.Text = System.Web.HttpUtility.HtmlEncode(strTitle)
         tn.NavigateUrl = strUrl & strKey
         tn.Target = strTarget
         tn.PopulateOnDemand = False

@@ -44,7 +44,7 @@ Public Class SOLVERELMatrixPresentation
 
     Protected Sub CreateRowElement(vertical_id As String, title As String)
         Controls.Add(New LiteralControl("<tr>"))
-        Controls.Add(New LiteralControl("<td width='33%'>" & title & "</td>"))
+        Controls.Add(New LiteralControl("<td width='33%'>" & System.Web.HttpUtility.HtmlEncode(title) & "</td>"))
         strVertical_id = vertical_id.Trim
         Dim arrH() As String = horizontals.Split(",")
 
@@ -92,7 +92,7 @@ Public Class SOLVERELMatrixPresentation
         Dim objDataItem As SolverelParameterContainer
         Do While objSupplier.Read
             objDataItem = objSupplier.GetCurrentRow
-            Controls.Add(New LiteralControl("<th>" & objDataItem.GetItemValue("Title").Replace("_", "<br>").Replace(" ", "<br>") & "</th>"))
+            Controls.Add(New LiteralControl("<th>" & System.Web.HttpUtility.HtmlEncode(objDataItem.GetItemValue("Title")).Replace("_", "<br>").Replace(" ", "<br>") & "</th>"))
 
         Loop
         Controls.Add(New LiteralControl("</tr></thead>"))

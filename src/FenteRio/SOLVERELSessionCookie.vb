@@ -33,8 +33,23 @@ Public Class SOLVERELSessionCookie
     Private Shared Function UseSessionForWebLevel() As Boolean
         Return ConfigurationManager.AppSettings("UseSessionForWebLevel").ToUpper = "Y"
     End Function
+    ''' <summary>
+    ''' De code van het niveau, beschermd met de machine key van de site: alleen de server maakt een geldige weblevelcheck.
+    ''' </summary>
+    Private Shared Function ProtectStorage(strStorage As String) As String
+        Return HttpServerUtility.UrlTokenEncode(System.Web.Security.MachineKey.Protect(Text.Encoding.UTF8.GetBytes(strStorage), "weblevelid"))
+    End Function
+    Private Shared Function UnprotectStorage(strCheck As String) As String
+        Return Text.Encoding.UTF8.GetString(System.Web.Security.MachineKey.Unprotect(HttpServerUtility.UrlTokenDecode(strCheck), "weblevelid"))
+    End Function
+    ''' <summary>
+    ''' Laat de browser ook de cookies van de request vergeten: ze komen verlopen terug.
+    ''' </summary>
     Public Shared Sub ClearCookies()
         HttpContext.Current.Response.Cookies.Clear()
+        For Each strName As String In HttpContext.Current.Request.Cookies.AllKeys
+            HttpContext.Current.Response.Cookies.Add(New HttpCookie(strName) With {.Expires = DateTime.Now.AddDays(-1)})
+        Next
     End Sub
 
     Public Shared Sub SetLoginLevel(ByVal strLevel As String)
@@ -44,6 +59,7 @@ Public Class SOLVERELSessionCookie
             Dim objCookie As HttpCookie
             objCookie = HttpContext.Current.Response.Cookies("Gebruiker")
             objCookie.Values("weblevelid") = ConvertLevel2Storage(strLevel)
+            objCookie.Values("weblevelcheck") = ProtectStorage(objCookie.Values("weblevelid"))
             objCookie.Expires = DateTime.Now.AddDays(5)
             HttpContext.Current.Response.Cookies.Add(objCookie)
         End If
@@ -57,6 +73,7 @@ Public Class SOLVERELSessionCookie
             Dim objCookie As HttpCookie
             objCookie = HttpContext.Current.Response.Cookies("Gebruiker")
             objCookie.Values("weblevelid") = ConvertLevel2Storage(strLevel)
+            objCookie.Values("weblevelcheck") = ProtectStorage(objCookie.Values("weblevelid"))
             objCookie.Values("loginname") = strNaam
             objCookie.Expires = DateTime.Now.AddDays(500)
             HttpContext.Current.Response.Cookies.Add(objCookie)
@@ -94,6 +111,16 @@ Public Class SOLVERELSessionCookie
         If strValue Is Nothing Then Return strValue
         Return strValue.Replace("'", "''")
     End Function
+    ''' <summary>
+    ''' Een waarde uit een cookie komt als SQL-tekst in de statement, ook waar de placeholder zonder quotes staat;
+    ''' daar blijft alleen een getal of een lijst van getallen (voor IN (...)) zoals hij is.
+    ''' </summary>
+    Private Shared Function ReplaceSqlText(strSql As String, strPlaceholder As String, strValue As String) As String
+        Dim strText As String = "'" & EscapeSqlValue(strValue) & "'"
+        strSql = strSql.Replace("'" & strPlaceholder & "'", strText)
+        If Text.RegularExpressions.Regex.IsMatch(If(strValue, ""), "^-?\d+(\.\d+)?(,-?\d+(\.\d+)?)*$") Then strText = strValue
+        Return strSql.Replace(strPlaceholder, strText)
+    End Function
 
     Public Shared Function ProcessSql(strSql As String) As String
         Dim objCookie As HttpCookie
@@ -109,13 +136,13 @@ Public Class SOLVERELSessionCookie
                     Dim arrValues() As String
                     For Each strKey As String In arrKeys
                         arrValues = objCollection.GetValues(strKey)
-                        strSql = strSql.Replace("#" & strKey.ToLower & "#", EscapeSqlValue(arrValues(0)))
+                        strSql = ReplaceSqlText(strSql, "#" & strKey.ToLower & "#", arrValues(0))
                     Next
                 End If
             End If
         Next
-        strSql = strSql.Replace("#language#", EscapeSqlValue(SOLVERELSessionCookie.GetLanguage))
-        strSql = strSql.Replace("#loginname#", EscapeSqlValue(SOLVERELSessionCookie.GetLoginName))
+        strSql = ReplaceSqlText(strSql, "#language#", SOLVERELSessionCookie.GetLanguage)
+        strSql = ReplaceSqlText(strSql, "#loginname#", SOLVERELSessionCookie.GetLoginName)
 
         Return strSql
     End Function
@@ -125,7 +152,7 @@ Public Class SOLVERELSessionCookie
             Dim oCookie As HttpCookie = HttpContext.Current.Request.Cookies("gebruiker")
             If UseSessionForWebLevel() Then
                 strWaarde = HttpContext.Current.Session("weblevelid")
-            ElseIf oCookie IsNot Nothing Then
+            ElseIf oCookie IsNot Nothing AndAlso UnprotectStorage(oCookie.Values("weblevelcheck")) = oCookie.Values("weblevelid") Then
                 strWaarde = ConvertStorage2Level(oCookie.Values("weblevelid"))
             End If
         Catch ex As Exception

@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Collections.Generic
+Imports System.Web
 
 Namespace FenteRio
 Public Class SOLVERELTagCloud
@@ -67,7 +68,7 @@ Public Class SOLVERELTagCloud
                 End Select
                 If k.Length > 1 Then
 
-                    Dim strItem As String = strTemplate.Replace("#class#", strStyle).Replace("#url#", strLink & k).Replace("#key#", k).Replace("#titel#", k.Substring(0, 1).ToUpper & k.Substring(1).ToLower)
+                    Dim strItem As String = strTemplate.Replace("#class#", strStyle).Replace("#url#", HttpUtility.HtmlEncode(strLink & k)).Replace("#key#", HttpUtility.HtmlEncode(k)).Replace("#titel#", HttpUtility.HtmlEncode(k.Substring(0, 1).ToUpper & k.Substring(1).ToLower))
                     If TargetBlank = True Then
                         strItem = strItem.Replace(" href=", " target='_blank' href=")
                     End If

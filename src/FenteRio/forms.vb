@@ -119,7 +119,7 @@ Public Class HTMLReport
         Dim objPC As SolverelParameterContainer
         Dim strFileName As String
         Dim strfilePath As String
-        strFileName = "upload/download.xls"
+        strFileName = "upload/download" & Guid.NewGuid().ToString("N") & ".xls"
         strfilePath = HttpContext.Current.Server.MapPath(strFileName)
         Dim fsTextSource As StreamWriter = File.CreateText(strfilePath)
 
@@ -181,7 +181,7 @@ Public Class HTMLReport
             sbRep.Append(strFileNameSource & " NIET gevonden")
             Return sbRep.ToString
         End If
-        strString = System.DateTime.Now.Millisecond.ToString
+        strString = Guid.NewGuid().ToString("N")
         strFileNameDest = "upload/" & strString & ".rtf"
 
         Try
@@ -242,7 +242,7 @@ Public Class HTMLReport
         Dim objDS As Data.DataSet
         Dim strFileName As String
         Dim strfilePath As String
-        strFileName = "upload/download.xml"
+        strFileName = "upload/download" & Guid.NewGuid().ToString("N") & ".xml"
         strfilePath = HttpContext.Current.Server.MapPath(strFileName)
         objDS = objSupplier.GetDataSet
         objDS.WriteXml(strfilePath, Data.XmlWriteMode.WriteSchema)
