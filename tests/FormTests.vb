@@ -1,3 +1,5 @@
+Imports System.IO
+Imports System.Net.Mail
 Imports System.Web
 Imports Xunit
 
@@ -139,6 +141,14 @@ Public Class FormTests
         Assert.Contains("RCPT TO:<ontvanger@localhost>", MailListener.Mails(1))
         Assert.Contains("Naam: Pietuit Belgie", MailListener.Mails(1))
         Assert.Equal("", New FormFactory2018().ProcessEmail(Values()))
+        ' The site's emailmaster.html wraps the message.
+        File.WriteAllText(TestSite.Folder & "emailmaster.html", "<html>#message#</html>")
+        Try
+            Assert.True(SolverelEmailFactory.AspxEmail.SendMail(New SmtpClient(), New MailMessage, "Titel", "<p>Hallo</p>", "piet@localhost"))
+            Assert.Contains("<html><p>Hallo</p></html>", MailListener.Mails(2))
+        Finally
+            File.Delete(TestSite.Folder & "emailmaster.html")
+        End Try
     End Sub
 
     <Fact> Public Sub MetaDataComesFromTheTemplateReportRowsAndPageTitle()

@@ -178,7 +178,6 @@ Namespace SolverelEmailFactory
                     objMailMessage.Body = strMessage
                 End If
 
-                objMailMessage.Body = strMessage
                 ' stel het ontvanger e-mailadres van de email in
                 ToevoegenOntvanger(objMailMessage, strTo)
                 ' zend de mail
