@@ -788,19 +788,25 @@ Public Class ASPControlFactory
 
         dbDB.OpenConnection(False)
 
-        strSql = conSOLVERELPara.ProcessStatement(strSql, False)
+        Try
 
-        solverel_supply = dbDB.ExecuteSupply(strSql, True)
+            strSql = conSOLVERELPara.ProcessStatement(strSql, False)
 
-        While solverel_supply.Read
+            solverel_supply = dbDB.ExecuteSupply(strSql, True)
 
-            conValues = solverel_supply.GetCurrentRowAsLookup
+            While solverel_supply.Read
 
-            objCtrl.Items.Add(New ListItem(CStr(conValues("Display")), CStr(conValues("Value"))))
+                conValues = solverel_supply.GetCurrentRowAsLookup
 
-        End While
+                objCtrl.Items.Add(New ListItem(CStr(conValues("Display")), CStr(conValues("Value"))))
 
-        dbDB.CloseConnection(True)
+            End While
+
+        Finally
+
+            dbDB.CloseConnection(True)
+
+        End Try
 
         objCtrl.Items.Add(New ListItem(SOLVERELHelperClass.ProcessLanguage(ConfigurationManager.AppSettings("mldMaakkeuze")), "-1"))
 

@@ -167,7 +167,7 @@ Namespace FenteRio
                         Case "Package"
                             strSql = "SELECT package_id, name FROM t_package WHERE name LIKE '%" & SqlText(strFilter) & "%'  ORDER BY tpos "
                         Case "RootPackage"
-                            strSql = String.Format("SELECT package_id, name FROM t_package  WHERE  name LIKE '%" & SqlText(strFilter) & "%' AND  parent_id= {0} order by tpos ", rootpackage_id)
+                            strSql = String.Format("SELECT package_id, name FROM t_package  WHERE  name LIKE '%{1}%' AND  parent_id= {0} order by tpos ", rootpackage_id, SqlText(strFilter))
                             intRootPackage = True
                         Case Else
 

@@ -10,7 +10,7 @@ Public Class SOLVERELHelperClass
     ''' <param name="strModule">DIAGRAM,ELEMENT,PACKAGE</param>
     Public Shared Function KruimelSpoor(ByVal strModule As String, ByVal strID As String, Optional ByVal blnUseStatus As Boolean = False) As String
         Dim strKruimel1 As String = ""
-        Dim objDB As SOLVERELDataBase
+        Dim objDB As SOLVERELDataBase = Nothing
         Dim strSQL As String = ""
         Dim objSupplier As SOLVERELSupplier
         Dim lngID As Long
@@ -93,6 +93,8 @@ Public Class SOLVERELHelperClass
         Catch ex As Exception
             Error2Log(ex)
             Return ""
+        Finally
+            If objDB IsNot Nothing Then objDB.CloseConnection(False)
         End Try
 
     End Function
@@ -101,7 +103,7 @@ Public Class SOLVERELHelperClass
         Dim strSQL As String
         Try
             strSQL = String.Format("SELECT t_package.name, parent.name as pname, t_package.parent_id " _
-                            & "FROM T_package LEFT JOIN t_package as parent AND t_package.parent_id = parent.package_id " _
+                            & "FROM T_package LEFT JOIN t_package as parent ON t_package.parent_id = parent.package_id " _
                             & "WHERE t_package.package_id = {0} ", strID)
             objDB.SupplierIsDataSet()
             objSupplier = objDB.ExecuteSupply(strSQL, True)
@@ -169,9 +171,9 @@ Public Class SOLVERELHelperClass
         If ConfigurationManager.AppSettings("ErrorDebug") = "SQL" Then
             Dim strLog As String = HttpContext.Current.Request.MapPath("App_Data") & "\SQL.log"
             If File.Exists(strLog) Then
-                objStream = New FileStream(strLog, FileMode.Append, FileAccess.Write)
+                objStream = New FileStream(strLog, FileMode.Append, FileAccess.Write, FileShare.ReadWrite)
             Else
-                objStream = New FileStream(strLog, FileMode.Create, FileAccess.Write)
+                objStream = New FileStream(strLog, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
             End If
             objWriter = New StreamWriter(objStream)
             objWriter.WriteLine(DateTime.Now.ToString("dddd, dd MMMM yyyy HH:mm:ss"))
@@ -190,9 +192,9 @@ Public Class SOLVERELHelperClass
         If ConfigurationManager.AppSettings("ErrorDebug") = "Yes" Then
             Dim strLog As String = HttpContext.Current.Request.MapPath("App_Data") & "\Error.log"
             If File.Exists(strLog) Then
-                objFileStream = New FileStream(strLog, FileMode.Append, FileAccess.Write)
+                objFileStream = New FileStream(strLog, FileMode.Append, FileAccess.Write, FileShare.ReadWrite)
             Else
-                objFileStream = New FileStream(strLog, FileMode.Create, FileAccess.Write)
+                objFileStream = New FileStream(strLog, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
             End If
             objWriter = New StreamWriter(objFileStream)
             objWriter.WriteLine(DateTime.Now.ToString("dddd, dd MMMM yyyy HH:mm:ss"))
@@ -278,6 +280,7 @@ Public Class SOLVERELHelperClass
             i = 0
             If Not IsNothing(colForm) Then
                 For i = 0 To colForm.Count - 1
+                    If colForm.GetKey(i) Is Nothing Then Continue For
                     strWaarde = CollectionElement2Value(colForm, i, SOLVERELSessionCookie.GetLoginLevel)
                     colPara.AddParameter(colForm.GetKey(i).ToLower, strWaarde, "USUAL")
                     strAlles &= colForm.GetKey(i) & strWaarde & vbCrLf
@@ -285,6 +288,7 @@ Public Class SOLVERELHelperClass
             End If
             If Not blnFormOnly And Not IsNothing(colQueryString) Then
                 For i = 0 To colQueryString.Count - 1
+                    If colQueryString.GetKey(i) Is Nothing Then Continue For
                     strWaarde = CollectionElement2Value(colQueryString, i, SOLVERELSessionCookie.GetLoginLevel)
                     If Not colPara.FindKey(colQueryString.GetKey(i).ToLower) Then
                         colPara.AddParameter(colQueryString.GetKey(i).ToLower, strWaarde, "USUAL")
@@ -371,6 +375,8 @@ Public Class SOLVERELHelperClass
             strMessage = "Fout in verwerken van de routine " & ex.Message
             Error2Log(ex)
             blnResult = False
+        Finally
+            objDB.CloseConnection(False)
         End Try
 
         Return blnResult

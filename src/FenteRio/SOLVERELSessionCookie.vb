@@ -87,7 +87,7 @@ Public Class SOLVERELSessionCookie
         Dim strCookieName As String = "Gebruiker"
         'Static controls inplaatsen => welke controls worden bewaard
         If strControls Is Nothing Then strControls = " "
-        If blnStatic Then strCookieName = " Controls"
+        If blnStatic Then strCookieName = "Controls"
 
         objCookie = HttpContext.Current.Response.Cookies(strCookieName)
         Dim iEnd As Int32 = colPara.GetItemCount

@@ -28,8 +28,8 @@ Public Class SOLVERELTagCloud
 
     Public Function Load() As String
         Dim strMarkup As String = ""
+        Dim objDB As New SOLVERELDatabase
         Try
-            Dim objDB As New SOLVERELDatabase
             objDB.OpenConnection(False)
 
             strSql = SOLVERELSessionCookie.ProcessSql(strSql)
@@ -43,6 +43,8 @@ Public Class SOLVERELTagCloud
             objDB.CloseConnection(True)
         Catch ex As Exception
             SOLVERELHelperClass.Error2Log(ex)
+        Finally
+            objDB.CloseConnection(False)
         End Try
 
         strMarkup = ProcessDictionary()

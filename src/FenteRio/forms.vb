@@ -25,34 +25,37 @@ Public Class HTMLReport
 
         objD = SOLVERELHelperClass.GetConnection(System.Configuration.ConfigurationManager.AppSettings(Control.ControlConnectionString))
         objD.OpenConnection(False)
-        If (Control.ControlType.ToUpper = "MAILMERGE XMLREPORT") Then
-            objSupplier = objD.ExecuteSupply(strSQL, False)
-        Else
-            objSupplier = objD.ExecuteSupply(strSQL, True)
-        End If
-        Select Case Control.ControlType.ToUpper
-            Case "LIST REPORT"
-                sbRep.Append(ReportList())
-            Case "GROUP REPORT"
-                sbRep.Append(ReportGroupList())
-            Case "DOUBLE GROUP REPORT"
-                sbRep.Append(ReportDoubleGroupList())
-            Case "TEMPLATE REPORT", "HTML HTML REPORT"
-                sbRep.Append(ReportHtml())
-            Case "HTML LIST REPORT"
-                sbRep.Append(ReportList(False))
-            Case "LABEL REPORT", "HTML LABEL REPORT"
-                sbRep.Append(ReportLabel())
-            Case "DETAIL REPORT", "HTML DETAIL REPORT"
-                sbRep.Append(ReportDetail())
-            Case "MAILMERGE REPORT"
-                sbRep.Append(ReportMailmerge())
-            Case "MAILMERGE XMLREPORT"
-                sbRep.Append(ReportMailmergeXML())
-            Case "RTF REPORT"
-                sbRep.Append(ReportRTF(objPC.GetItemValue("formtitle"), objPC.GetItemValue("webformid")))
-        End Select
-        objD.CloseConnection(False)
+        Try
+            If (Control.ControlType.ToUpper = "MAILMERGE XMLREPORT") Then
+                objSupplier = objD.ExecuteSupply(strSQL, False)
+            Else
+                objSupplier = objD.ExecuteSupply(strSQL, True)
+            End If
+            Select Case Control.ControlType.ToUpper
+                Case "LIST REPORT"
+                    sbRep.Append(ReportList())
+                Case "GROUP REPORT"
+                    sbRep.Append(ReportGroupList())
+                Case "DOUBLE GROUP REPORT"
+                    sbRep.Append(ReportDoubleGroupList())
+                Case "TEMPLATE REPORT", "HTML HTML REPORT"
+                    sbRep.Append(ReportHtml())
+                Case "HTML LIST REPORT"
+                    sbRep.Append(ReportList(False))
+                Case "LABEL REPORT", "HTML LABEL REPORT"
+                    sbRep.Append(ReportLabel())
+                Case "DETAIL REPORT", "HTML DETAIL REPORT"
+                    sbRep.Append(ReportDetail())
+                Case "MAILMERGE REPORT"
+                    sbRep.Append(ReportMailmerge())
+                Case "MAILMERGE XMLREPORT"
+                    sbRep.Append(ReportMailmergeXML())
+                Case "RTF REPORT"
+                    sbRep.Append(ReportRTF(objPC.GetItemValue("formtitle"), objPC.GetItemValue("webformid")))
+            End Select
+        Finally
+            objD.CloseConnection(False)
+        End Try
         Return sbRep.ToString
 
     End Function
@@ -83,6 +86,8 @@ Public Class HTMLReport
                     strRes = ReportDetail()
                 Case "HTML LABEL REPORT"
                     strRes = ReportLabel()
+                Case Else
+                    strRes = ""
             End Select
             strControl = "#" & objPC.GetItemValue("ControlName").ToLower & "#"
             strText = strText.Replace(strControl, strRes)
@@ -170,7 +175,7 @@ Public Class HTMLReport
         Dim objPC As SolverelParameterContainer
         Dim strDest As String
         Dim strSource As String
-        Dim fsTextDest As StreamWriter
+        Dim fsTextDest As StreamWriter = Nothing
         Dim frSourceText As StreamReader
         Dim strFileNameDest As String
         Dim strFileNameSource As String
@@ -196,10 +201,9 @@ Public Class HTMLReport
                 objPC = objSupplier.GetCurrentRow()
                 strSource = strSource.Replace("@@", "#")
                 For i As Integer = 1 To objPC.GetItemCount
-                    strValue = objPC.GetItemValue(objPC.GetItemName(i))
+                    strValue = SOLVERELHelperClass.NullIsEmpty(objPC.GetItemValue(objPC.GetItemName(i)))
                     strSource = strSource.Replace("#" & objPC.GetItemName(i) & "#", strValue)
                 Next
-                strSource = strSource.Replace("NULL", "")
             End While
             strSource = ReportControls2Text(strSource, strFormid, True)
             strSource = strSource.Replace("â‚¬", "€ ")
@@ -220,6 +224,9 @@ Public Class HTMLReport
         Catch ex As Exception
             SOLVERELHelperClass.Error2Log(ex)
             sbRep.Append("Foutmelding " & ex.Message)
+            Return sbRep.ToString
+        Finally
+            If fsTextDest IsNot Nothing Then fsTextDest.Close()
         End Try
         If (ConfigurationManager.AppSettings("toonrtflink") = "Ja") Then
             sbRep.Append("<A HREF=""" & strFileNameDest & """ target='_blank' download >Download bestand</A>" & vbCrLf)
@@ -405,10 +412,9 @@ Public Class HTMLReport
             strReportResult = IIf(Control.ControlHTML.Length > 10, Control.ControlHTML, Control.ControlTypeTemplate)
             strReportResult = strReportResult.Replace("@@", "#")
             For i = 1 To objPC.GetItemCount
-                strResult = objPC.GetItemValue(objPC.GetItemName(i))
+                strResult = SOLVERELHelperClass.NullIsEmpty(objPC.GetItemValue(objPC.GetItemName(i)))
                 strReportResult = strReportResult.Replace("#" & objPC.GetItemName(i) & "#", strResult)
             Next
-            strReportResult = strReportResult.Replace("NULL", "")
             strHtml = strHtml & strReportResult
         End While
         If (strHtml.Length = 0) Then
