@@ -47,11 +47,15 @@ Public Class HelperTests
         TestSite.Request("", Nothing, {objCookie})
         Assert.Equal("1", SOLVERELSessionCookie.GetLoginLevel())
         Assert.Equal("'''s-Hertogenbosch'", SOLVERELSessionCookie.ProcessSql("'#stad#'"))
-        ' A code that the client puts in the cookie itself gives no level.
+        ' A code or a name that the client puts in the cookie itself gives no login.
         objCookie = TestSite.LevelCookie("3")
         objCookie.Values("weblevelid") = ")GZ"
         TestSite.Request("", Nothing, {objCookie})
         Assert.Equal("1", SOLVERELSessionCookie.GetLoginLevel())
+        objCookie = TestSite.LevelCookie("3")
+        objCookie.Values("loginname") = "piet"
+        TestSite.Request("", Nothing, {objCookie})
+        Assert.Equal("1", SOLVERELSessionCookie.GetLoginName())
         TestSite.Request()
         Assert.Equal("1 NL", SOLVERELSessionCookie.GetLoginLevel() & " " & SOLVERELSessionCookie.GetLanguage())
         TestSite.Request("", Nothing, {TestSite.LevelCookie("6")})

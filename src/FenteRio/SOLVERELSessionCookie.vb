@@ -34,13 +34,21 @@ Public Class SOLVERELSessionCookie
         Return ConfigurationManager.AppSettings("UseSessionForWebLevel").ToUpper = "Y"
     End Function
     ''' <summary>
-    ''' De code van het niveau, beschermd met de machine key van de site: alleen de server maakt een geldige weblevelcheck.
+    ''' De code van het niveau en de naam in de cookie, met de machine key van de site beschermd in weblevelcheck:
+    ''' alleen de server maakt een weblevelcheck die past.
     ''' </summary>
-    Private Shared Function ProtectStorage(strStorage As String) As String
-        Return HttpServerUtility.UrlTokenEncode(System.Web.Security.MachineKey.Protect(Text.Encoding.UTF8.GetBytes(strStorage), "weblevelid"))
+    Private Shared Function CookieLogin(objCookie As HttpCookie) As String
+        Return objCookie.Values("weblevelid") & "|" & objCookie.Values("loginname")
     End Function
-    Private Shared Function UnprotectStorage(strCheck As String) As String
-        Return Text.Encoding.UTF8.GetString(System.Web.Security.MachineKey.Unprotect(HttpServerUtility.UrlTokenDecode(strCheck), "weblevelid"))
+    Private Shared Sub ProtectCookie(objCookie As HttpCookie)
+        objCookie.Values("weblevelcheck") = HttpServerUtility.UrlTokenEncode(System.Web.Security.MachineKey.Protect(Text.Encoding.UTF8.GetBytes(CookieLogin(objCookie)), "weblevelid"))
+    End Sub
+    Private Shared Function CookieIsProtected(objCookie As HttpCookie) As Boolean
+        Try
+            Return Text.Encoding.UTF8.GetString(System.Web.Security.MachineKey.Unprotect(HttpServerUtility.UrlTokenDecode(objCookie.Values("weblevelcheck")), "weblevelid")) = CookieLogin(objCookie)
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
     ''' <summary>
     ''' Laat de browser ook de cookies van de request vergeten: ze komen verlopen terug.
@@ -59,7 +67,7 @@ Public Class SOLVERELSessionCookie
             Dim objCookie As HttpCookie
             objCookie = HttpContext.Current.Response.Cookies("Gebruiker")
             objCookie.Values("weblevelid") = ConvertLevel2Storage(strLevel)
-            objCookie.Values("weblevelcheck") = ProtectStorage(objCookie.Values("weblevelid"))
+            ProtectCookie(objCookie)
             objCookie.Expires = DateTime.Now.AddDays(5)
             HttpContext.Current.Response.Cookies.Add(objCookie)
         End If
@@ -73,8 +81,8 @@ Public Class SOLVERELSessionCookie
             Dim objCookie As HttpCookie
             objCookie = HttpContext.Current.Response.Cookies("Gebruiker")
             objCookie.Values("weblevelid") = ConvertLevel2Storage(strLevel)
-            objCookie.Values("weblevelcheck") = ProtectStorage(objCookie.Values("weblevelid"))
             objCookie.Values("loginname") = strNaam
+            ProtectCookie(objCookie)
             objCookie.Expires = DateTime.Now.AddDays(500)
             HttpContext.Current.Response.Cookies.Add(objCookie)
         End If
@@ -152,7 +160,7 @@ Public Class SOLVERELSessionCookie
             Dim oCookie As HttpCookie = HttpContext.Current.Request.Cookies("gebruiker")
             If UseSessionForWebLevel() Then
                 strWaarde = HttpContext.Current.Session("weblevelid")
-            ElseIf oCookie IsNot Nothing AndAlso UnprotectStorage(oCookie.Values("weblevelcheck")) = oCookie.Values("weblevelid") Then
+            ElseIf oCookie IsNot Nothing AndAlso CookieIsProtected(oCookie) Then
                 strWaarde = ConvertStorage2Level(oCookie.Values("weblevelid"))
             End If
         Catch ex As Exception
@@ -167,7 +175,7 @@ Public Class SOLVERELSessionCookie
             Dim oCookie As HttpCookie = HttpContext.Current.Request.Cookies("gebruiker")
             If UseSessionForWebLevel() Then
                 strName = HttpContext.Current.Session("loginname")
-            ElseIf oCookie IsNot Nothing Then
+            ElseIf oCookie IsNot Nothing AndAlso CookieIsProtected(oCookie) Then
                 strName = oCookie.Values("loginname")
             End If
         Catch ex As Exception
