@@ -28,7 +28,7 @@ Public Class HelperTests
         Assert.Equal("3 piet EN Delft", String.Join(" ", SOLVERELSessionCookie.GetLoginLevel(), SOLVERELSessionCookie.GetLoginName(),
             SOLVERELSessionCookie.GetLanguage(), SOLVERELSessionCookie.GetCookieValue("stad")))
         ' A cookie value goes in as SQL text, whether its placeholder stands between quotes or not; numbers stay numbers.
-        Assert.Equal("3|'piet'|'EN'|'Delft'|1,2", SOLVERELSessionCookie.ProcessSql("#weblevelid#|'#loginname#'|#language#|#stad#|#nummers#"))
+        Assert.Equal("3|'piet'|'EN'|'Delft'|1,2|'%Delft%'", SOLVERELSessionCookie.ProcessSql("#weblevelid#|'#loginname#'|#language#|#stad#|#nummers#|'%#stad#%'"))
         Assert.Equal("Delft", SOLVERELSessionCookie.GetCurrentCookiesAsParameters().GetItemValue("stad"))
         ' Logging out: the browser gets its cookies back expired.
         SOLVERELSessionCookie.ClearCookies()

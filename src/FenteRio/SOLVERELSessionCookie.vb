@@ -120,14 +120,14 @@ Public Class SOLVERELSessionCookie
         Return strValue.Replace("'", "''")
     End Function
     ''' <summary>
-    ''' Een waarde uit een cookie komt als SQL-tekst in de statement, ook waar de placeholder zonder quotes staat;
-    ''' daar blijft alleen een getal of een lijst van getallen (voor IN (...)) zoals hij is.
+    ''' Een waarde uit een cookie komt als SQL-tekst in de statement: binnen quotes met de quotes verdubbeld, daarbuiten
+    ''' tussen quotes, behalve een getal of een lijst van getallen (voor IN (...)), die blijft zoals hij is.
     ''' </summary>
     Private Shared Function ReplaceSqlText(strSql As String, strPlaceholder As String, strValue As String) As String
-        Dim strText As String = "'" & EscapeSqlValue(strValue) & "'"
-        strSql = strSql.Replace("'" & strPlaceholder & "'", strText)
-        If Text.RegularExpressions.Regex.IsMatch(If(strValue, ""), "^-?\d+(\.\d+)?(,-?\d+(\.\d+)?)*$") Then strText = strValue
-        Return strSql.Replace(strPlaceholder, strText)
+        Dim strText As String = EscapeSqlValue(If(strValue, ""))
+        Dim strOutside As String = If(Text.RegularExpressions.Regex.IsMatch(strText, "^-?\d+(\.\d+)?(,-?\d+(\.\d+)?)*$"), strText, "'" & strText & "'")
+        Return Text.RegularExpressions.Regex.Replace(strSql, Text.RegularExpressions.Regex.Escape(strPlaceholder),
+            Function(objMatch) If(strSql.Substring(0, objMatch.Index).Split("'"c).Length Mod 2 = 0, strText, strOutside))
     End Function
 
     Public Shared Function ProcessSql(strSql As String) As String
