@@ -71,6 +71,9 @@ Public Class HelperTests
             SOLVERELSessionCookie.SetLoginLevel("3", "piet")
             Assert.Equal("3 piet", SOLVERELSessionCookie.GetLoginLevel() & " " & SOLVERELSessionCookie.GetLoginName())
             Assert.Equal(0, HttpContext.Current.Response.Cookies.Count)
+            ' Logging out forgets the login in the session too.
+            SOLVERELSessionCookie.ClearCookies()
+            Assert.Equal("1 ", SOLVERELSessionCookie.GetLoginLevel() & " " & SOLVERELSessionCookie.GetLoginName())
         Finally
             TestSite.Setting("UseSessionForWebLevel", "N")
         End Try

@@ -51,9 +51,14 @@ Public Class SOLVERELSessionCookie
         End Try
     End Function
     ''' <summary>
-    ''' Laat de browser ook de cookies van de request vergeten: ze komen verlopen terug.
+    ''' Laat de browser ook de cookies van de request vergeten: ze komen verlopen terug. Met UseSessionForWebLevel op Y
+    ''' vergeet ook de sessie niveau en naam.
     ''' </summary>
     Public Shared Sub ClearCookies()
+        If UseSessionForWebLevel() Then
+            HttpContext.Current.Session.Remove("weblevelid")
+            HttpContext.Current.Session.Remove("loginname")
+        End If
         HttpContext.Current.Response.Cookies.Clear()
         For Each strName As String In HttpContext.Current.Request.Cookies.AllKeys
             HttpContext.Current.Response.Cookies.Add(New HttpCookie(strName) With {.Expires = DateTime.Now.AddDays(-1)})
