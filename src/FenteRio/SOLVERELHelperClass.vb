@@ -10,7 +10,7 @@ Public Class SOLVERELHelperClass
     ''' <param name="strModule">DIAGRAM,ELEMENT,PACKAGE</param>
     Public Shared Function KruimelSpoor(ByVal strModule As String, ByVal strID As String, Optional ByVal blnUseStatus As Boolean = False) As String
         Dim strKruimel1 As String = ""
-        Dim objDB As SOLVERELDataBase = Nothing
+        Dim objDB As SOLVERELDatabase = Nothing
         Dim strSQL As String = ""
         Dim objSupplier As SOLVERELSupplier
         Dim lngID As Long
@@ -226,7 +226,7 @@ Public Class SOLVERELHelperClass
     ''' Zoek de loginGegevens op
     ''' </summary>
     Public Shared Function GetLoginData(ByVal strLogin As String, ByVal strWachtwoord As String, ByVal strSql As String) As SolverelParameterContainer
-        Dim objDB As SOLVERELDataBase
+        Dim objDB As SOLVERELDatabase
         Dim objSupplier As SOLVERELSupplier
         Dim objPara As SolverelParameterContainer
         If strWachtwoord.IndexOf(" ") > -1 Or strWachtwoord.IndexOf("(") > -1 Then
@@ -258,11 +258,11 @@ Public Class SOLVERELHelperClass
         Return Left(strPassword, 5) = "BRTJE"
     End Function
     Public Shared Function GetConnection() As SOLVERELDatabase
-        Dim objDB As New SOLVERELDataBase
+        Dim objDB As New SOLVERELDatabase
         Return objDB
     End Function
     Public Shared Function GetConnection(ByVal strCon As String) As SOLVERELDatabase
-        Dim objDB As New SOLVERELDataBase(strCon)
+        Dim objDB As New SOLVERELDatabase(strCon)
         Return objDB
     End Function
     Public Shared Function HasTinyMCE() As Boolean

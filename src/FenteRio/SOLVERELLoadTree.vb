@@ -26,13 +26,13 @@ Public Class SOLVERELLoadTree
         Dim objRow As New SolverelParameterContainer
         Dim strID As String
         Dim objContentsNode As TreeNode
-        Dim objDB As SOLVERELDataBase
+        Dim objDB As SOLVERELDatabase
         Dim objDS As SOLVERELSupplier
         Try
             If strOperations.IndexOf("Add") > -1 And strAdd.Length > 0 Then
                 PopulateNew(rootnode, strAdd)
             End If
-            objDB = New SOLVERELDataBase
+            objDB = New SOLVERELDatabase
             objDB.OpenConnection(False)
             objDS = objDB.ExecuteSupply(strSql, True)
             While objDS.Read
@@ -54,7 +54,7 @@ Public Class SOLVERELLoadTree
 
     Public Sub LoadDefaultNode(ByVal strSql As String, ByVal strSleutel As String, ByVal strGroup As String, ByVal strDisplay As String, ByVal strModify As String, ByVal strAdd As String, ByVal rootnode As TreeNode, ByVal strGroupImage As String, ByVal strNodeImage As String)
         'Load child nodes
-        Dim objDB As SOLVERELDataBase
+        Dim objDB As SOLVERELDatabase
         Dim objDS As SOLVERELSupplier
         Dim strID As String
         Dim objContentsNode As TreeNode
@@ -66,7 +66,7 @@ Public Class SOLVERELLoadTree
             If strOperations.IndexOf("Add") > -1 And strAdd.Length > 0 Then
                 PopulateNew(rootnode, strAdd)
             End If
-            objDB = New SOLVERELDataBase
+            objDB = New SOLVERELDatabase
             objDB.OpenConnection(False)
             objDS = objDB.ExecuteSupply(strSql, True)
             While objDS.Read
