@@ -10,9 +10,7 @@ Public Class SOLVERELJavascriptHelper
     ''' Returns a script block, or an empty string when building it fails.
     ''' </summary>
     Public Shared Function MakeJavascripts(strFormid As String) As String
-        Dim strStatus As String = ""
-        strStatus = MakeValidationScript(strFormid)
-        Return strStatus
+        Return MakeValidationScript(strFormid)
     End Function
 
     Private Shared Function MakeValidationScript(strFormId) As String
@@ -63,7 +61,6 @@ Public Class SOLVERELJavascriptHelper
 
             strScript = build.ToString()
         Catch ex As Exception
-            Dim strProbleem As String = ex.ToString
             strScript = ""
         End Try
         Return strScript

@@ -70,8 +70,6 @@ Public Class ASPControlFactory
 
             Dim solverel_supply As SOLVERELSupplier = dbDB.ExecuteSupply(strSql, True)
 
-            Dim blnMoreRows As Boolean = True
-
             If solverel_supply.Read Then
 
                 conSOLVERELPara = solverel_supply.GetCurrentRow
@@ -183,8 +181,6 @@ Public Class ASPControlFactory
         Dim solverel_supply As SOLVERELSupplier
         Dim conSOLVERELPara As SolverelParameterContainer
 
-        Dim i As Int16 = 0
-
         Try
 
             dbDB = New SOLVERELDatabase
@@ -197,8 +193,6 @@ Public Class ASPControlFactory
             solverel_supply = dbDB.ExecuteSupply(strSql, True)
 
             If solverel_supply.Read Then
-
-                i += 1
 
                 conSOLVERELPara = solverel_supply.GetCurrentRow
 
@@ -350,7 +344,7 @@ Public Class ASPControlFactory
 
     Public Shared Sub WebLevel2Control(control As ListControl)
 
-        Dim strSql As String = String.Format("SELECT [weblevelid],[weblevel] FROM WEBLEVEL UNION SELECT '', ' -- Maak je keuze-- ' FROM WEBDEFAULT ORDER BY 1")
+        Dim strSql As String = "SELECT [weblevelid],[weblevel] FROM WEBLEVEL UNION SELECT '', ' -- Maak je keuze-- ' FROM WEBDEFAULT ORDER BY 1"
 
         Sql2ListControl(strSql, control, "weblevelid", "weblevel", ConfigurationManager.AppSettings("connectionstring"))
 
@@ -401,7 +395,7 @@ Public Class ASPControlFactory
 
         If ds.Tables.Count > 0 Then
 
-            Dim oCol As New DataColumn("DisplayColumn", System.Type.GetType("System.String"), Columns2Expression(ds.Tables(0).Columns))
+            Dim oCol As New DataColumn("DisplayColumn", GetType(String), Columns2Expression(ds.Tables(0).Columns))
 
             ds.Tables(0).Columns.Add(oCol)
 
@@ -490,10 +484,6 @@ Public Class ASPControlFactory
 
             Dim conSOLVERELPara As SolverelParameterContainer = GetSqlStatement("SELECT form_sql FROM WEBFORM WHERE form_title = '" & Replace(strTitle, "'", "''") & "' AND form_type = 'Source code'")
 
-            If conSOLVERELPara.GetItemCount() > 0 Then
-
-            End If
-
             strResult = conSOLVERELPara.GetItemValue("form_sql")
 
         Catch ex As Exception
@@ -512,8 +502,6 @@ Public Class ASPControlFactory
         Dim solverel_supply As SOLVERELSupplier
 
         Dim conSOLVERELPara As New SolverelParameterContainer
-
-        Dim strMelding As String = ""
 
         Try
 

@@ -58,7 +58,6 @@ Public Class SOLVERELControlContainer
             Dim Db As SOLVERELDatabase = SOLVERELHelperClass.GetConnection()
             Db.OpenConnection(False)
             Dim objSupplier As SOLVERELSupplier = Db.ExecuteSupply(strSql, True)
-            Dim bln As Boolean = True
             Do While objSupplier.Read
                 objControl = objSupplier.GetCurrentRow
                 AddControl(objControl)
@@ -206,9 +205,7 @@ Public Class FormFactory2018
 
             colPara = colFormValues
             db = New SOLVERELDatabase()
-            Dim intReturn As Integer = 1
             db.OpenConnection(False)
-            intReturn = 1
             objSupplier = db.ExecuteSupply(strSql, True)
             If objSupplier.Read Then
                 pc = objSupplier.GetCurrentRow()
@@ -282,8 +279,6 @@ Public Class FormFactory2018
         End If
     End Function
     Public Sub MakeFormControls(webformid As String, colFormControls As SolverelParameterContainer)
-        Dim ctl As New SolverelParameterContainer
-
         colControl.CreateControlContainer(webformid)
         VerwerkForminControls(colFormControls)
 
@@ -326,14 +321,12 @@ Public Class FormFactory2018
     End Function
     Public Function LoadSelectData2Control() As Boolean
         Dim blnReturn As Boolean = False
-        Dim pc As New SolverelParameterContainer ' Container whitch will be filled by geselecteerdegegevens 
+        Dim pc As New SolverelParameterContainer ' Container which will be filled by geselecteerdegegevens
         Dim db As SOLVERELDatabase = Nothing
-        Dim strSelectSql As String
         Dim sqlstatement As String
 
         Try
             db = SOLVERELHelperClass.GetConnection()
-            strSelectSql = SelectCommand
             sqlstatement = SelectCommand
 
             If sqlstatement.Length > 5 Then
@@ -366,7 +359,6 @@ Public Class FormFactory2018
         Dim blnReturn As Boolean = False
         Dim strReturn As String = ""
 
-        strReturn = ""
         blnReturn = SOLVERELHelperClass.ProcessSqlStatementArray(statement, strReturn, FormElements)
 
 

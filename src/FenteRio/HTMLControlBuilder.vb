@@ -434,8 +434,6 @@ Public Class HTMLControlBuilder
         objDb = New SOLVERELDatabase(strConnection)
 
         sb = New StringBuilder
-        Dim blnSelected As Boolean
-        blnSelected = False
 
         objDb.OpenConnection()
         strSql = SOLVERELHelperClass.ProcessSQL(strSql)
@@ -466,11 +464,9 @@ Public Class HTMLControlBuilder
         Dim objDb As SOLVERELDatabase
         Dim strId As String
         Dim sb As System.Text.StringBuilder
-        Dim blnSelected As Boolean
         Dim objPC As SolverelParameterContainer
 
         blnFirst = True
-        blnSelected = False
 
         sb = New StringBuilder
         sb.Append("<input type=""hidden"" name='" & strName & "' value=""" & System.Net.WebUtility.HtmlEncode(strVal) & """ >")
@@ -529,15 +525,13 @@ Public Class HTMLControlBuilder
 
     Public Function MakeHtmlReport() As String
         Dim objPC As SolverelParameterContainer
-        Dim strResult As String
         Dim objReport As HTMLReport
 
         objPC = New SolverelParameterContainer
         objReport = New HTMLReport
         objReport.Control = New SOLVERELControl
         objReport.Control.Parameters2Control(Me.objPC)
-        strResult = objReport.VerwerkReport(objPC)
-        Return strResult
+        Return objReport.VerwerkReport(objPC)
     End Function
 
     Private Function MakeOptionList(ByVal strSql As String, ByVal strValue As String) As String
@@ -547,12 +541,10 @@ Public Class HTMLControlBuilder
         Dim objDb As SOLVERELDatabase
         Dim sup As SOLVERELSupplier
         Dim col As Collection
-        Dim blnSelected As Boolean
 
         objDb = New SOLVERELDatabase(strConnection)
 
         sb = New StringBuilder
-        blnSelected = False
 
         objDb.OpenConnection()
         strSql = SOLVERELHelperClass.ProcessSQL(strSql)
@@ -611,12 +603,10 @@ Public Class HTMLControlBuilder
         Dim objDb As SOLVERELDatabase
         Dim sup As SOLVERELSupplier
         Dim col As Collection
-        Dim blnSelected As Boolean
 
         objDb = New SOLVERELDatabase(strConnection)
 
         sb = New StringBuilder
-        blnSelected = False
 
         objDb.OpenConnection()
         strSql = SOLVERELHelperClass.ProcessSQL(strSql)

@@ -1,5 +1,4 @@
 Imports System.Web.UI.WebControls
-Imports System.Data.SqlClient
 
 
 Namespace FenteRio

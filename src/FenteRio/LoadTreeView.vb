@@ -1,5 +1,4 @@
 Imports System.Web.UI.WebControls
-Imports System.Data.SqlClient
 
 
 Namespace FenteRio
@@ -159,7 +158,6 @@ Namespace FenteRio
                     Dim objSupplier As SOLVERELSupplier
 
                     Dim objDatabase As SOLVERELDatabase
-                    Dim intRootPackage As Boolean = False
                     ' Package lists all packages flat, by tpos. RootPackage lists only the
                     ' children of rootpackage_id, by tpos. Any other node lists its direct
                     ' children, by name.
@@ -168,7 +166,6 @@ Namespace FenteRio
                             strSql = "SELECT package_id, name FROM t_package WHERE name LIKE '%" & SqlText(strFilter) & "%'  ORDER BY tpos "
                         Case "RootPackage"
                             strSql = String.Format("SELECT package_id, name FROM t_package  WHERE  name LIKE '%{1}%' AND  parent_id= {0} order by tpos ", rootpackage_id, SqlText(strFilter))
-                            intRootPackage = True
                         Case Else
 
                             strSql = "SELECT package_id, name FROM t_package  WHERE  name LIKE '%" &

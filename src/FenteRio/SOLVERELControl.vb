@@ -260,7 +260,6 @@ Public Class SOLVERELControl
         Dim supply As SOLVERELSupplier
         Dim row As Collection
         Dim sb As New StringBuilder
-        Dim boolRead As Boolean = False
 
         db.OpenConnection(False)
         strSql = SOLVERELHelperClass.ProcessSQL(strSql, False, False)
@@ -277,7 +276,6 @@ Public Class SOLVERELControl
             sb.Append(" >" & HttpUtility.HtmlEncode(row("Display")))
             If intVertical > 0 Then sb.Append("<br />" + vbCrLf)
         Loop
-        If strVal.Length = 0 Then strVal = "-9999"
         If intVertical > 0 Then sb.Append("<br />" + vbCrLf)
         db.CloseConnection(True)
         Return sb.ToString
@@ -287,15 +285,13 @@ Public Class SOLVERELControl
     Public Function MakeHtmlReport() As String
         Dim ParameterContainer As New SolverelParameterContainer
         Dim Verslag As HTMLReport
-        Dim tempstring As String
         ControlHTMLFooter = ControlHTMLFooter.Replace(vbCrLf, "")
         ControlHTMLHeader = ControlHTMLHeader.Replace(vbCrLf, "")
         ControlHTML = ControlHTML.Replace(vbCrLf, "")
 
         Verslag = New HTMLReport(FormFactory)
         Verslag.Control = Me
-        tempstring = Verslag.VerwerkReport(ParameterContainer)
-        Return tempstring
+        Return Verslag.VerwerkReport(ParameterContainer)
     End Function
 
 
@@ -305,7 +301,6 @@ Public Class SOLVERELControl
         Dim supply As SOLVERELSupplier
         Dim row As Collection
         Dim sb As New StringBuilder
-        Dim boolRead As Boolean = False
 
         db.OpenConnection(False)
 
@@ -327,7 +322,6 @@ Public Class SOLVERELControl
         Dim sb As New StringBuilder
         Dim images As String() = System.IO.Directory.GetFiles(SOLVERELHelperClass.GetImageMap(True))
         Dim sMap As String
-        Dim boolRead As Boolean = True
         Dim boolVerdrietig As Boolean
         Dim strExt() As String = {".jpg", ".jpeg", ".gif", ".png"}
         Dim strx As String
@@ -356,7 +350,6 @@ Public Class SOLVERELControl
         Dim supply As SOLVERELSupplier
         Dim row As Collection
         Dim sb As New StringBuilder
-        Dim boolRead As Boolean = False
         db.OpenConnection(False)
         strSql = SOLVERELHelperClass.ProcessSQL(strSql, False, False)
 

@@ -162,8 +162,7 @@ Public Class SOLVERELHelperClass
         Return strImageMap
     End Function
     Public Shared Function MakeHtmlHeader() As String
-        Dim strHtml As String = ""
-        Return strHtml
+        Return ""
     End Function
     Public Shared Sub SQL2Log(ByVal strComments As String, ByVal strError As String)
         Dim objWriter As StreamWriter
@@ -258,12 +257,10 @@ Public Class SOLVERELHelperClass
         Return Left(strPassword, 5) = "BRTJE"
     End Function
     Public Shared Function GetConnection() As SOLVERELDatabase
-        Dim objDB As New SOLVERELDatabase
-        Return objDB
+        Return New SOLVERELDatabase
     End Function
     Public Shared Function GetConnection(ByVal strCon As String) As SOLVERELDatabase
-        Dim objDB As New SOLVERELDatabase(strCon)
-        Return objDB
+        Return New SOLVERELDatabase(strCon)
     End Function
     Public Shared Function HasTinyMCE() As Boolean
         HasTinyMCE = Directory.Exists(HttpContext.Current.Server.MapPath("tinyMCE"))
@@ -275,15 +272,12 @@ Public Class SOLVERELHelperClass
         Dim i As Integer
         Dim strWaarde As String
         Dim colPara As New SolverelParameterContainer
-        Dim strAlles As String = ""
         Try
-            i = 0
             If Not IsNothing(colForm) Then
                 For i = 0 To colForm.Count - 1
                     If colForm.GetKey(i) Is Nothing Then Continue For
                     strWaarde = CollectionElement2Value(colForm, i, SOLVERELSessionCookie.GetLoginLevel)
                     colPara.AddParameter(colForm.GetKey(i).ToLower, strWaarde, "USUAL")
-                    strAlles &= colForm.GetKey(i) & strWaarde & vbCrLf
                 Next
             End If
             If Not blnFormOnly And Not IsNothing(colQueryString) Then
@@ -293,7 +287,6 @@ Public Class SOLVERELHelperClass
                     If Not colPara.FindKey(colQueryString.GetKey(i).ToLower) Then
                         colPara.AddParameter(colQueryString.GetKey(i).ToLower, strWaarde, "USUAL")
                     End If
-                    strAlles &= colQueryString.GetKey(i) & strWaarde & vbCrLf
 
                 Next
 
@@ -311,7 +304,6 @@ Public Class SOLVERELHelperClass
     ''' </summary>
     Public Shared Function CollectionElement2Value(ByVal col As NameValueCollection, ByVal intTeller As Integer, ByVal level As String) As String
         Dim strCollection As String = ""
-        Dim strDecryptie As String
         Try
             Dim intAantal As Integer = col.GetValues(intTeller).Length
             If intAantal = 0 Then

@@ -1,7 +1,6 @@
 Imports System.Text
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports System.Xml.XPath
 Namespace FenteRio
 Public Class SOLVERELMatrixPresentation
     Protected strCells As String
@@ -99,7 +98,6 @@ Public Class SOLVERELMatrixPresentation
     End Sub
     Private Sub CreateCell(strWaarde As String)
         Dim strVHKey As String = "[V" & strVertical_id & "H" & strHorizontal_id & "]"
-        Dim strVHNaam As String = strVertical_id & "H" & strHorizontal_id
         Controls.Add(New LiteralControl("<td align='center' >"))
         If strCells.Contains(strVHKey) Then
             Controls.Add(New LiteralControl(strWaarde))

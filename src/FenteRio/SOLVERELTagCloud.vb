@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports System.Collections.Generic
 Imports System.Web
 
@@ -27,7 +26,6 @@ Public Class SOLVERELTagCloud
     End Sub
 
     Public Function Load() As String
-        Dim strMarkup As String = ""
         Dim objDB As New SOLVERELDatabase
         Try
             objDB.OpenConnection(False)
@@ -47,8 +45,7 @@ Public Class SOLVERELTagCloud
             objDB.CloseConnection(False)
         End Try
 
-        strMarkup = ProcessDictionary()
-        Return strMarkup
+        Return ProcessDictionary()
 
     End Function
     Private Function ProcessDictionary() As String

@@ -128,7 +128,6 @@ Public Class HTMLReport
         strfilePath = HttpContext.Current.Server.MapPath(strFileName)
         Dim fsTextSource As StreamWriter = File.CreateText(strfilePath)
 
-        intI = 1
         blnFirst = True
 
         While objSupplier.Read
@@ -307,7 +306,6 @@ Public Class HTMLReport
         Dim strOldGroup As String
         'First Column is Group
         strOldGroup = "XYZ"
-        intI = 1
         blnFirst = True
         While objSupplier.Read
             objPC = objSupplier.GetCurrentRow
@@ -358,7 +356,6 @@ Public Class HTMLReport
         'First two Columns are Groups
         strOldGroup1 = "XYZ"
         strOldGroup2 = "XYZ"
-        intI = 1
         blnFirst = True
         While objSupplier.Read
             objPC = objSupplier.GetCurrentRow
@@ -398,7 +395,6 @@ Public Class HTMLReport
     End Function
 
     Public Function ReportHtml() As String
-        Dim sbRep As New StringBuilder
         Dim strResult As String
         Dim strReportResult As String = ""
         Dim strHtml As String = ""
@@ -529,7 +525,6 @@ Public Class MenuFactory
             objD.CloseConnection(False)
         Catch ex As Exception
             SOLVERELHelperClass.Error2Log(ex)
-            Dim strMessage As String = ex.Message
         End Try
     End Sub
     Public Sub ClearStaticMenu()
@@ -596,7 +591,6 @@ Public Class MenuFactory
             objD.CloseConnection(False)
         Catch ex As Exception
             SOLVERELHelperClass.Error2Log(ex)
-            Dim strMessage As String = ex.Message
         End Try
     End Sub
     Private Sub LoadMenuItem(ByVal objPC As SolverelParameterContainer)
@@ -627,7 +621,6 @@ Public Class MenuFactory
             strStaticMenu += strTemp
         Catch ex As Exception
             SOLVERELHelperClass.Error2Log(ex)
-            Dim strMessage As String = ex.Message
         End Try
     End Sub
 

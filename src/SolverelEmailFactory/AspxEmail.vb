@@ -2,8 +2,6 @@ Imports System.Net
 Imports System.Net.Mail
 Imports System.Configuration
 Imports System
-Imports System.Array
-Imports System.Data.SqlClient
 Imports System.Text
 Imports FenteRio.FenteRio
 Imports System.IO
