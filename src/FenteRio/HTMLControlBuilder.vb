@@ -124,7 +124,7 @@ Public Class HTMLControlBuilder
     End Function
 
     Private Function CreateSingleControl(ByVal strControlType As String, ByVal blnFirst As Boolean) As String
-        Dim strDatum As String
+        Dim strChecked As String
         Dim sb As StringBuilder
         Dim strValue As String
         Dim blnHiddenFound As Boolean
@@ -225,8 +225,8 @@ Public Class HTMLControlBuilder
             Case "CHECKBOX"
                 sb.Append("<td colspan=" & objPC.GetItemValue("Colspan") & " >")
                 sb.Append("<input type=""checkbox"" name=""P_" & objPC.GetItemValue("ControlName") & """ ")
-                strDatum = SetControlValue(objPC.GetItemValue("controlname"))
-                If strDatum = "1" Or strDatum.ToUpper = "TRUE" Then
+                strChecked = SetControlValue(objPC.GetItemValue("controlname"))
+                If strChecked = "1" Or strChecked.ToUpper = "TRUE" Then
                     sb.Append(" checked ")
                 End If
                 sb.Append(" onClick= ""javascript:if(this.checked){ document.forms[0]." & objPC.GetItemValue("ControlName") & ".value='1'}")
@@ -524,14 +524,14 @@ Public Class HTMLControlBuilder
     End Function
 
     Public Function MakeHtmlReport() As String
-        Dim objPC As SolverelParameterContainer
+        Dim objParameters As SolverelParameterContainer
         Dim objReport As HTMLReport
 
-        objPC = New SolverelParameterContainer
+        objParameters = New SolverelParameterContainer
         objReport = New HTMLReport
         objReport.Control = New SOLVERELControl
-        objReport.Control.Parameters2Control(Me.objPC)
-        Return objReport.VerwerkReport(objPC)
+        objReport.Control.Parameters2Control(objPC)
+        Return objReport.VerwerkReport(objParameters)
     End Function
 
     Private Function MakeOptionList(ByVal strSql As String, ByVal strValue As String) As String
@@ -570,8 +570,8 @@ Public Class HTMLControlBuilder
         Dim lst() As String  'Dit wordt het array met #items
         Dim strItem As String 'Dit wordt een entry uit het array
         Dim blnOK As Boolean
-        Dim strFile As String
-        Dim ary() As String = {".jpg", ".jpeg", ".gif", ".png"}
+        Dim strExtension As String
+        Dim arrExtensions() As String = {".jpg", ".jpeg", ".gif", ".png"}
 
         sb = New Text.StringBuilder
         lst = IO.Directory.GetFiles(SOLVERELHelperClass.GetImageMap(True))
@@ -580,8 +580,8 @@ Public Class HTMLControlBuilder
             strItem = strItem.Replace(SOLVERELHelperClass.GetImageMap(True) & IO.Path.DirectorySeparatorChar, SOLVERELHelperClass.GetImageMap(False) & "/")
             strItem = strItem.ToLower
             blnOK = False
-            For Each strFile In ary
-                If strItem.IndexOf(strFile) > 0 Then
+            For Each strExtension In arrExtensions
+                If strItem.IndexOf(strExtension) > 0 Then
                     blnOK = True
                     Exit For
                 End If

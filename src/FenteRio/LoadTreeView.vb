@@ -55,9 +55,9 @@ Namespace FenteRio
                     If strElements.IndexOf(objParaColl.GetItemValue("searchcode")) > -1 Then
                         ' The image name is the search code with spaces turned into underscores:
                         ' "business actor" gives business_actor.png.
-                        Dim tvnItem1 As New TreeNode(objParaColl.GetItemValue("description"), "Entity_type", $"javarchimate/archimate/images/{objParaColl.GetItemValue("searchcode").Replace(" ", "_")}.png")
-                        tvnItem1.PopulateOnDemand = True
-                        rootNode.ChildNodes.Add(tvnItem1)
+                        Dim tvnItem As New TreeNode(objParaColl.GetItemValue("description"), "Entity_type", $"javarchimate/archimate/images/{objParaColl.GetItemValue("searchcode").Replace(" ", "_")}.png")
+                        tvnItem.PopulateOnDemand = True
+                        rootNode.ChildNodes.Add(tvnItem)
                     End If
                 End While
 

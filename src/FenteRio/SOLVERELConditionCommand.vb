@@ -3,19 +3,19 @@ Public Class SOLVERELConditionCommand
 
     Public Shared Function ProcessCommand(strCommand As String, Optional colPara As SolverelParameterContainer = Nothing) As String()
 
-        Dim strConditionCommand As String() = {"</subcommand>"}
+        Dim arrSeparator As String() = {"</subcommand>"}
 
         strCommand = strCommand.Replace("<subcommand>", "")
 
         strCommand = strCommand.Replace("<condition>", "")
 
-        Dim strReturn As String() = strCommand.Split(strConditionCommand, StringSplitOptions.None)
+        Dim arrCommands As String() = strCommand.Split(arrSeparator, StringSplitOptions.None)
 
         'De returnwaarde is een array
 
-        strReturn = ProcessCondition(strReturn, colPara)
+        arrCommands = ProcessCondition(arrCommands, colPara)
 
-        Return strReturn
+        Return arrCommands
 
     End Function
 
@@ -23,13 +23,13 @@ Public Class SOLVERELConditionCommand
 
         Const C_STR_SEP As String = "</condition>"
 
-        Dim strConditionCommand As String() = {C_STR_SEP}
+        Dim arrSeparator As String() = {C_STR_SEP}
 
         Dim strCondition As String
 
         Dim i As Integer
 
-        Dim strReturn As String()
+        Dim arrParts As String()
 
         Dim strCommand As String
 
@@ -41,11 +41,11 @@ Public Class SOLVERELConditionCommand
 
             If strCommand.IndexOf(C_STR_SEP) >= 0 Then
 
-                strReturn = strCommand.Split(strConditionCommand, StringSplitOptions.None)
+                arrParts = strCommand.Split(arrSeparator, StringSplitOptions.None)
 
-                strCondition = strReturn(0)
+                strCondition = arrParts(0)
                 If colPara IsNot Nothing Then strCondition = colPara.ProcessStatement(strCondition, False)
-                strCommand = strReturn(1)
+                strCommand = arrParts(1)
 
                 'Verwerk de condities. Als aan de conditie is voldaan
                 'wordt het commando verwerkt
@@ -74,26 +74,26 @@ Public Class SOLVERELConditionCommand
 
     Private Shared Function EvaluateCondition(strConditie As String) As Boolean
 
-        Dim strConditionCommand As String() = {"=="}
-        Dim strConditionCommand2 As String() = {"<>"}
+        Dim arrEqual As String() = {"=="}
+        Dim arrNotEqual As String() = {"<>"}
 
-        Dim Condition As String()
+        Dim arrParts As String()
 
         Dim result As Boolean = False
 
         If strConditie.IndexOf("==") > 0 Then
 
-            Condition = strConditie.Split(strConditionCommand, StringSplitOptions.None)
+            arrParts = strConditie.Split(arrEqual, StringSplitOptions.None)
 
-            result = Condition(0).Trim().ToLower() = Condition(1).Trim().ToLower()
+            result = arrParts(0).Trim().ToLower() = arrParts(1).Trim().ToLower()
 
         End If
 
         If strConditie.IndexOf("<>") > 0 Then
 
-            Condition = strConditie.Split(strConditionCommand2, StringSplitOptions.None)
+            arrParts = strConditie.Split(arrNotEqual, StringSplitOptions.None)
 
-            result = Condition(0).Trim().ToLower() <> Condition(1).Trim().ToLower()
+            result = arrParts(0).Trim().ToLower() <> arrParts(1).Trim().ToLower()
 
         End If
 

@@ -322,17 +322,17 @@ Public Class SOLVERELControl
         Dim sb As New StringBuilder
         Dim images As String() = System.IO.Directory.GetFiles(SOLVERELHelperClass.GetImageMap(True))
         Dim sMap As String
-        Dim boolVerdrietig As Boolean
+        Dim boolImage As Boolean
         Dim strExt() As String = {".jpg", ".jpeg", ".gif", ".png"}
-        Dim strx As String
+        Dim strExtension As String
         For Each image As String In images
             sMap = image
             sMap = sMap.Replace(SOLVERELHelperClass.GetImageMap(True) + "\", SOLVERELHelperClass.GetImageMap(False) + "/")
             sMap = sMap.ToLower
-            boolVerdrietig = False
-            For Each strx In strExt
-                If sMap.IndexOf(strx) > 0 Then
-                    boolVerdrietig = True
+            boolImage = False
+            For Each strExtension In strExt
+                If sMap.IndexOf(strExtension) > 0 Then
+                    boolImage = True
                     Exit For
                 End If
             Next
@@ -379,11 +379,11 @@ Public Class SOLVERELControl
         Dim ParameterContainer As SolverelParameterContainer
         Dim Value As String
         Dim teller As Integer
-        Dim strSQLL As String = ""
-        strSQLL = SOLVERELHelperClass.ProcessSQL(ControlSQL, False, False)
+        Dim strSql As String = ""
+        strSql = SOLVERELHelperClass.ProcessSQL(ControlSQL, False, False)
         db = SOLVERELHelperClass.GetConnection(System.Configuration.ConfigurationManager.AppSettings(ControlConnectionString))
         db.OpenConnection(False)
-        supply = db.ExecuteSupply(strSQLL, True)
+        supply = db.ExecuteSupply(strSql, True)
 
         IsFirstRow = True
         teller = 1
@@ -437,7 +437,7 @@ Public Class SOLVERELControl
     Public Function MakeBulletListviewer() As String
 
         Dim sb As New StringBuilder
-        Dim strSQLL As String
+        Dim strSql As String
         Dim db As SOLVERELDatabase
         Dim supply As SOLVERELSupplier
         Dim IsFirstRow As Boolean = True
@@ -456,10 +456,10 @@ Public Class SOLVERELControl
         If ControlHTML.Length > 0 Then
             strUsersListed = ControlHTML
         End If
-        strSQLL = SOLVERELHelperClass.ProcessSQL(ControlSQL, False, False)
+        strSql = SOLVERELHelperClass.ProcessSQL(ControlSQL, False, False)
         db = SOLVERELHelperClass.GetConnection(System.Configuration.ConfigurationManager.AppSettings(ControlConnectionString))
         db.OpenConnection(False)
-        supply = db.ExecuteSupply(strSQLL, True)
+        supply = db.ExecuteSupply(strSql, True)
         strOldValue = "Groepsnaam"
         sb.Append("<div class=""row"" >")
         Do While supply.Read
@@ -488,21 +488,21 @@ Public Class SOLVERELControl
     Public Function MakeDetailviewer() As String
 
         Dim sb As New StringBuilder
-        Dim strSQLL As String
+        Dim strSql As String
         Dim db As SOLVERELDatabase
         Dim supply As SOLVERELSupplier
         Dim ParameterContainer As SolverelParameterContainer
         Dim Value As String
         Dim teller As Integer
-        strSQLL = SOLVERELHelperClass.ProcessSQL(ControlSQL, False, False)
+        strSql = SOLVERELHelperClass.ProcessSQL(ControlSQL, False, False)
         db = SOLVERELHelperClass.GetConnection(System.Configuration.ConfigurationManager.AppSettings(ControlConnectionString))
         db.OpenConnection(False)
-        supply = db.ExecuteSupply(strSQLL, True)
+        supply = db.ExecuteSupply(strSql, True)
         sb.Append("<table class='table table-hover'><tbody>")
         Dim rowtemplate As String
-        Dim boolHasRows As Boolean = True
+        Dim boolNoRows As Boolean = True
         Do While supply.Read
-            boolHasRows = False
+            boolNoRows = False
             ParameterContainer = supply.GetCurrentRow
             teller = 1
             Do While teller <= ParameterContainer.GetItemCount
@@ -515,7 +515,7 @@ Public Class SOLVERELControl
             Loop
         Loop
         sb.Append("</tbody></table>")
-        If boolHasRows Then
+        If boolNoRows Then
             sb.Append("<h2>Geen gegevens gevonden, mogelijk vanwege autorisatiebeperkingen</h2>")
         End If
         db.CloseConnection(True)

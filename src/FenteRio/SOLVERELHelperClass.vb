@@ -9,7 +9,7 @@ Public Class SOLVERELHelperClass
     ''' </summary>
     ''' <param name="strModule">DIAGRAM,ELEMENT,PACKAGE</param>
     Public Shared Function KruimelSpoor(ByVal strModule As String, ByVal strID As String, Optional ByVal blnUseStatus As Boolean = False) As String
-        Dim strKruimel1 As String = ""
+        Dim strKruimels As String = ""
         Dim objDB As SOLVERELDatabase = Nothing
         Dim strSQL As String = ""
         Dim objSupplier As SOLVERELSupplier
@@ -75,19 +75,19 @@ Public Class SOLVERELHelperClass
                         Else
                             strModuleName = strModule
                         End If
-                        Dim strNuweKruimel As String = String.Format("<a href='FrmDetail.aspx?module={2}&id={1}' >{0}</a> | ", HttpUtility.HtmlEncode(dr("Name").ToString), dr("id"), strModuleName.ToUpper)
+                        Dim strNieuweKruimel As String = String.Format("<a href='FrmDetail.aspx?module={2}&id={1}' >{0}</a> | ", HttpUtility.HtmlEncode(dr("Name").ToString), dr("id"), strModuleName.ToUpper)
                         If blnUseStatus Then
                             If dr("Status") <> "Approved" Then
-                                strNuweKruimel = HttpUtility.HtmlEncode(dr("Name").ToString) & " | "
+                                strNieuweKruimel = HttpUtility.HtmlEncode(dr("Name").ToString) & " | "
                             End If
                         End If
-                        If Not strKruimel1.Contains(strNuweKruimel) Then
-                            strKruimel1 &= strNuweKruimel
+                        If Not strKruimels.Contains(strNieuweKruimel) Then
+                            strKruimels &= strNieuweKruimel
                         End If
                     Next
                 End If
                 objDB.CloseConnection(True)
-                Return "<span class=""label label-primary"">" & strKruimel1 & "</span>"
+                Return "<span class=""label label-primary"">" & strKruimels & "</span>"
             End If
             Return ""
         Catch ex As Exception

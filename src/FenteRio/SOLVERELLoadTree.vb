@@ -27,16 +27,16 @@ Public Class SOLVERELLoadTree
         Dim strID As String
         Dim objContentsNode As TreeNode
         Dim objDB As SOLVERELDatabase
-        Dim objDS As SOLVERELSupplier
+        Dim objSupplier As SOLVERELSupplier
         Try
             If strOperations.IndexOf("Add") > -1 And strAdd.Length > 0 Then
                 PopulateNew(rootnode, strAdd)
             End If
             objDB = New SOLVERELDatabase
             objDB.OpenConnection(False)
-            objDS = objDB.ExecuteSupply(strSql, True)
-            While objDS.Read
-                objRow = objDS.GetCurrentRow
+            objSupplier = objDB.ExecuteSupply(strSql, True)
+            While objSupplier.Read
+                objRow = objSupplier.GetCurrentRow
                 strID = objRow.GetItemValue(strSleutel)
                 objContentsNode = SetNode(strID, objRow.GetItemValue(strDisplay), strModify)
                 objContentsNode.ImageUrl = strImageUrl
@@ -55,12 +55,12 @@ Public Class SOLVERELLoadTree
     Public Sub LoadDefaultNode(ByVal strSql As String, ByVal strSleutel As String, ByVal strGroup As String, ByVal strDisplay As String, ByVal strModify As String, ByVal strAdd As String, ByVal rootnode As TreeNode, ByVal strGroupImage As String, ByVal strNodeImage As String)
         'Load child nodes
         Dim objDB As SOLVERELDatabase
-        Dim objDS As SOLVERELSupplier
+        Dim objSupplier As SOLVERELSupplier
         Dim strID As String
         Dim objContentsNode As TreeNode
         Dim objRow As New SolverelParameterContainer
         Dim strGroupVorige As String = "XYZ"
-        Dim strNode As New TreeNode
+        Dim objGroupNode As New TreeNode
 
         Try
             If strOperations.IndexOf("Add") > -1 And strAdd.Length > 0 Then
@@ -68,16 +68,16 @@ Public Class SOLVERELLoadTree
             End If
             objDB = New SOLVERELDatabase
             objDB.OpenConnection(False)
-            objDS = objDB.ExecuteSupply(strSql, True)
-            While objDS.Read
-                objRow = objDS.GetCurrentRow
+            objSupplier = objDB.ExecuteSupply(strSql, True)
+            While objSupplier.Read
+                objRow = objSupplier.GetCurrentRow
 
                 'Opmaken van de groep-node
                 If objRow.GetItemValue(strGroup).ToUpper <> strGroupVorige.ToUpper Then
-                    strNode = New TreeNode(objRow.GetItemValue(strGroup), objRow.GetItemValue(strGroup))
-                    strNode.PopulateOnDemand = False
-                    strNode.ImageUrl = strGroupImage
-                    rootnode.ChildNodes.Add(strNode)
+                    objGroupNode = New TreeNode(objRow.GetItemValue(strGroup), objRow.GetItemValue(strGroup))
+                    objGroupNode.PopulateOnDemand = False
+                    objGroupNode.ImageUrl = strGroupImage
+                    rootnode.ChildNodes.Add(objGroupNode)
                     strGroupVorige = objRow.GetItemValue(strGroup)
                 End If
                 'Toevoegen van de lijn-node
@@ -86,7 +86,7 @@ Public Class SOLVERELLoadTree
                 objContentsNode = SetNode(strID, objRow.GetItemValue(strDisplay), strModify)
                 objContentsNode.ToolTip = objRow.GetItemValue(strDisplay)
                 objContentsNode.ImageUrl = strNodeImage
-                strNode.ChildNodes.Add(objContentsNode)
+                objGroupNode.ChildNodes.Add(objContentsNode)
             End While
             objDB.CloseConnection(True)
         Catch ex As Exception

@@ -55,10 +55,10 @@ Public Class SOLVERELMatrixPresentation
                     Dim lngHorizontal As Long
                     If Not Long.TryParse(strVertical_id, lngVertical) Then lngVertical = -1
                     If Not Long.TryParse(strHorizontal_id, lngHorizontal) Then lngHorizontal = -1
-                    Dim strSql1 As String = "SELECT '[V'  +  cast([start_object_id] as varchar(10))  +  'H'  +  cast([end_object_id] as varchar(10))  +  ']' as sleutels, [connector_type] as weergave FROM t_connector WHERE start_object_id = " & lngVertical.ToString & "  AND end_object_id  = " & lngHorizontal.ToString & " "
-                    strSql1 &= " UNION SELECT '[V'  +  cast([end_object_id] as varchar(10))  +  'H'  +  cast([start_object_id] as varchar(10))  +  ']' as sleutels, [connector_type] as weergave FROM t_connector WHERE end_object_id = " & lngVertical.ToString & "  AND start_object_id  = " & lngHorizontal.ToString & "  "
+                    Dim strSql As String = "SELECT '[V'  +  cast([start_object_id] as varchar(10))  +  'H'  +  cast([end_object_id] as varchar(10))  +  ']' as sleutels, [connector_type] as weergave FROM t_connector WHERE start_object_id = " & lngVertical.ToString & "  AND end_object_id  = " & lngHorizontal.ToString & " "
+                    strSql &= " UNION SELECT '[V'  +  cast([end_object_id] as varchar(10))  +  'H'  +  cast([start_object_id] as varchar(10))  +  ']' as sleutels, [connector_type] as weergave FROM t_connector WHERE end_object_id = " & lngVertical.ToString & "  AND start_object_id  = " & lngHorizontal.ToString & "  "
 
-                    Dim objDataItem As SolverelParameterContainer = ASPControlFactory.Statement2SingleRow(strSql1, System.Configuration.ConfigurationManager.AppSettings("eap_connection"))
+                    Dim objDataItem As SolverelParameterContainer = ASPControlFactory.Statement2SingleRow(strSql, System.Configuration.ConfigurationManager.AppSettings("eap_connection"))
                     CreateCell(objDataItem.GetItemValue("weergave"))
                 Else
                     CreateCell("X")
@@ -69,14 +69,14 @@ Public Class SOLVERELMatrixPresentation
         Controls.Add(New LiteralControl("</tr>"))
     End Sub
     Protected Sub BuildCellsList(objSupplier As SOLVERELSupplier)
-        Dim oSB As New StringBuilder
+        Dim sbCells As New StringBuilder
         Dim objDataItem As SolverelParameterContainer
         Do While objSupplier.Read
             objDataItem = objSupplier.GetCurrentRow
 
-            oSB.Append(objDataItem.GetItemValue("Sleutels") & ",")
+            sbCells.Append(objDataItem.GetItemValue("Sleutels") & ",")
         Loop
-        strCells = oSB.ToString
+        strCells = sbCells.ToString
 
     End Sub
     Protected Function GetOptions(strValue As String) As String

@@ -118,7 +118,7 @@ Public Class HTMLReport
         Dim sbRep As New StringBuilder
         Dim strValue As String
         Dim strLine As String
-        Dim strITemName As String
+        Dim strItemName As String
         Dim intI As Integer
         Dim blnFirst As Boolean
         Dim objPC As SolverelParameterContainer
@@ -139,8 +139,8 @@ Public Class HTMLReport
                     If (intI > 1) Then
                         strLine = strLine + vbTab
                     End If
-                    strITemName = objPC.GetItemName(intI)
-                    strLine = strLine + strITemName
+                    strItemName = objPC.GetItemName(intI)
+                    strLine = strLine + strItemName
                     intI = intI + 1
                 End While
                 fsTextSource.WriteLine(strLine)
@@ -178,15 +178,15 @@ Public Class HTMLReport
         Dim frSourceText As StreamReader
         Dim strFileNameDest As String
         Dim strFileNameSource As String
-        Dim strString As String
+        Dim strGuid As String
         strFileNameSource = HttpContext.Current.Server.MapPath("app_data/" & strTitel & ".rtf")
 
         If (Not IsInFolder(strFileNameSource, HttpContext.Current.Server.MapPath("app_data")) OrElse Not File.Exists(strFileNameSource)) Then
             sbRep.Append(strFileNameSource & " NIET gevonden")
             Return sbRep.ToString
         End If
-        strString = Guid.NewGuid().ToString("N")
-        strFileNameDest = "upload/" & strString & ".rtf"
+        strGuid = Guid.NewGuid().ToString("N")
+        strFileNameDest = "upload/" & strGuid & ".rtf"
 
         Try
             frSourceText = New StreamReader(strFileNameSource)

@@ -80,7 +80,7 @@ Namespace SolverelEmailFactory
         ''' outcome. When there are no rows, only the "Geen gegevens" line is returned.
         ''' </summary>
         Private Shared Function EmailList(objSupplier As SOLVERELSupplier, strTitle As String, strHtml As String) As String
-            Dim strResult As New StringBuilder
+            Dim sbResult As New StringBuilder
             Dim objParameters As SolverelParameterContainer
             Dim j As Int16
 
@@ -108,15 +108,15 @@ Namespace SolverelEmailFactory
                     Dim strStatus As String = ""
 
                     If Not ASPControlFactory.VerstuurMail(strTitle, strContent, ConfigurationManager.AppSettings("verzenderEmail"), objParameters.GetItemValue(objParameters.GetItemName(1)), strStatus) Then
-                        strResult.Append("Versturen email is mislukt<BR><BR>")
+                        sbResult.Append("Versturen email is mislukt<BR><BR>")
                     Else
-                        strResult.Append($"Versturen email naar {objParameters.GetItemValue(objParameters.GetItemName(1))} is gelukt<BR>")
+                        sbResult.Append($"Versturen email naar {objParameters.GetItemValue(objParameters.GetItemName(1))} is gelukt<BR>")
                     End If
                 Loop While objSupplier.Read()
             Else
-                strResult.Append("Geen gegevens gevonden voor e-mailing<br>")
+                sbResult.Append("Geen gegevens gevonden voor e-mailing<br>")
             End If
-            Return strResult.ToString()
+            Return sbResult.ToString()
         End Function
 
         Private Shared Sub ToevoegenOntvanger(objMailMessage As MailMessage, strEmail As String)
@@ -133,10 +133,10 @@ Namespace SolverelEmailFactory
             Dim strStatus As String = ""
             Dim strInhoud As String = ProcessMessage(strTemplate, colPara)
             ' parameters to screen message
-            Dim dimConditie As Array = SOLVERELConditionCommand.ProcessCommand(strInhoud)
+            Dim arrCommands As Array = SOLVERELConditionCommand.ProcessCommand(strInhoud)
             Dim strMessage As String
             strInhoud = ""
-            For Each strMessage In dimConditie
+            For Each strMessage In arrCommands
                 strInhoud += strMessage
             Next
 
