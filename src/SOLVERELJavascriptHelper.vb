@@ -13,7 +13,7 @@ Public Class SOLVERELJavascriptHelper
         Return MakeValidationScript(strFormid)
     End Function
 
-    Private Shared Function MakeValidationScript(strFormId) As String
+    Private Shared Function MakeValidationScript(strFormId As String) As String
         Dim strScript As String
         Dim objDatabase As New SOLVERELDatabase(ConfigurationManager.AppSettings("connectionstring"))
         Try
@@ -24,7 +24,7 @@ Public Class SOLVERELJavascriptHelper
             If Int32.TryParse(strFormId, intFormId) Then
                 sql = $"SELECT * FROM WEBCONTROL WHERE webformid = {strFormId} "
             Else
-                sql = $"SELECT * FROM WEBCONTROL, WEBFORM WHERE WEBCONTROL.webformid = WEBFORM.webformid AND  WEBFORM.formtitle = '{SqlText(CStr(strFormId))}' "
+                sql = $"SELECT * FROM WEBCONTROL, WEBFORM WHERE WEBCONTROL.webformid = WEBFORM.webformid AND  WEBFORM.formtitle = '{SqlText(strFormId)}' "
             End If
             sql = SOLVERELHelperClass.ProcessSQL(sql, False, False)
 
